@@ -275,20 +275,20 @@ Public Class MainForm
     ''' </summary>
     Private Sub Searcher_SearchComplete(ByVal Sender As Object, ByVal Status As AccountSearcher.SearchResultStatus, ByVal e As AccountLastLogonEventArgs) Handles Searcher.SearchComplete
         'Update the status/progress label, and update the UI as appropraite
-        If Status = AccountSearcher.SearchResultStatus.Successful Then
+        If Status = AccountSearcher.SearchResultStatus.Success Then
             WriteDebugEntry("Search completed successfully, " & e.SearchResultsList.Count & " accounts found")
             ' EndSearch runs before ShowResultsInGrid so the count written there is not replaced
             ' by "No items loaded".
             EndSearch("Search completed successfully")
             UpdateStatusLabelImage(My.Resources.ok_16)
             ShowResultsInGrid(e.SearchResultsList)
-        ElseIf Status = AccountSearcher.SearchResultStatus.Warning Then
+        ElseIf Status = AccountSearcher.SearchResultStatus.Warnings Then
             WriteDebugEntry(e.UpdateDetails)
             EndSearch("Search completed with warnings")
             UpdateStatusLabelImage(My.Resources.text_bubble_16)
             ShowResultsInGrid(e.SearchResultsList)
             ShowAlert("Search completed but the following warnings were encountered: " & (vbCrLf) & e.UpdateSummary)
-        ElseIf Status = AccountSearcher.SearchResultStatus.Failed Then
+        ElseIf Status = AccountSearcher.SearchResultStatus.Errors Then
             WriteDebugEntry("Search failed - " & e.UpdateSummary)
             EndSearch("Search failed")
             UpdateStatusLabelImage(My.Resources.close_16)
@@ -304,10 +304,25 @@ Public Class MainForm
         DeselectAll()
     End Sub
 
+    ''' <summary>
+    ''' Columns are listed by header text, which is unique within each column set. The hidden
+    ''' SelectedCol and UserOrComputerCol are not offered, and the OK branch only touches listed
+    ''' columns, so those two keep their visibility.
+    ''' </summary>
     Private Sub SelectColumnsToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles SelectColumnsToolStripMenuItem.Click
         Using Columns As New SelectColumnsDialog
-            If Columns.ShowDialog = Windows.Forms.DialogResult.OK Then
+            For Each Col As DataGridViewColumn In ResultsDGV.Columns
+                If Col.Name <> "SelectedCol" AndAlso Col.Name <> "UserOrComputerCol" Then
+                    Columns.ColumnsListBox.Items.Add(Col.HeaderText, Col.Visible)
+                End If
+            Next
 
+            If Columns.ShowDialog = Windows.Forms.DialogResult.OK Then
+                For Each Col As DataGridViewColumn In ResultsDGV.Columns
+                    If Columns.ColumnsListBox.Items.Contains(Col.HeaderText) Then
+                        Col.Visible = Columns.ColumnsListBox.CheckedItems.Contains(Col.HeaderText)
+                    End If
+                Next
             End If
         End Using
     End Sub
@@ -474,7 +489,7 @@ Public Class MainForm
 
         FindLbl.Text = SearchDescBuilder.ToString
 
-        If Searcher.LastLogonCollectionMethod = AccountSearcher.LastLogonQueryMode.AllDomainControllers Then
+        If Searcher.LastLogonCollectionMethod = AccountSearcher.LastLogonQueryMode.EntireDomain Then
             DCsLbl.Text = "All domain controllers in the domain"
         ElseIf Searcher.LastLogonCollectionMethod = AccountSearcher.LastLogonQueryMode.SpecificDomainControllers Then
             DCsLbl.Text = "Specific domain controllers"
@@ -692,7 +707,7 @@ Public Class MainForm
                 ' A DomainControllers element with no children means all domain controllers, which
                 ' matches what SaveSettings writes for an empty list.
                 If DomainControllersNode Is Nothing OrElse DomainControllersNode.HasChildNodes = False Then
-                    NewSearcher.LastLogonCollectionMethod = AccountSearcher.LastLogonQueryMode.AllDomainControllers
+                    NewSearcher.LastLogonCollectionMethod = AccountSearcher.LastLogonQueryMode.EntireDomain
                 Else
                     NewSearcher.LastLogonCollectionMethod = AccountSearcher.LastLogonQueryMode.SpecificDomainControllers
 
@@ -1278,7 +1293,7 @@ Public Class MainForm
                     Return False
                 End If
             End Using
-        ElseIf SelectedAction.Type = AccountAction.AccountActionType.MoveAccount Then
+        ElseIf SelectedAction.Type = AccountAction.AccountActionType.Move Then
             Dim moveDlg As New Prinovan.ActiveDirectory.SelectAdContainerDialog
 
             moveDlg.Title = "Select the container that you would like to move the account(s) to:"
@@ -1305,7 +1320,7 @@ Public Class MainForm
                 If SingleAction Then WriteDebugEntry("Action cancelled at user's request")
                 Return False
             End If
-        ElseIf SelectedAction.Type = AccountAction.AccountActionType.AddToGroup OrElse SelectedAction.Type = AccountAction.AccountActionType.RemoveGroup Then
+        ElseIf SelectedAction.Type = AccountAction.AccountActionType.AddToGroup OrElse SelectedAction.Type = AccountAction.AccountActionType.RemoveFromGroup Then
             Using GroupPrompt As New StringEntryForm
                 GroupPrompt.Text = "Specify Group Name"
                 GroupPrompt.MainImage.Image = My.Resources.group_48
@@ -1331,10 +1346,10 @@ Public Class MainForm
                     Return False
                 End If
             End Using
-        ElseIf SelectedAction.Type = AccountAction.AccountActionType.RemoveAllGroups Then
+        ElseIf SelectedAction.Type = AccountAction.AccountActionType.RemoveFromAllGroups Then
             'Give the user an alert via a pop up if setting is enabled
             If My.Settings.PrimaryGroup Then MessageBox.Show("The selected accounts will not be removed from their primary group as Active Directory requires that all accounts have a Primary Group ID defined." & (vbCrLf & vbCrLf) & "This warning can be disabled from the Tools->Preferences window.", "Primary Group Alert", MessageBoxButtons.OK, MessageBoxIcon.Information)
-        ElseIf SelectedAction.Type = AccountAction.AccountActionType.SetUserExpiryDate Then
+        ElseIf SelectedAction.Type = AccountAction.AccountActionType.Expire Then
             ' Expiry date, hiding from address lists and home drive deletion are refused for
             ' computer accounts before any prompt is shown.
             If Not UsersOrComputers Then
@@ -1355,7 +1370,7 @@ Public Class MainForm
                     Return False
                 End If
             End Using
-        ElseIf SelectedAction.Type = AccountAction.AccountActionType.HideFromExchangeAddressList Then
+        ElseIf SelectedAction.Type = AccountAction.AccountActionType.HideFromAddressBook Then
             If Not UsersOrComputers Then
                 MessageBox.Show("Computers cannot be hidden from Exchange address lists", "Users Only", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 If SingleAction Then WriteDebugEntry("Action cancelled as computers cannot be hidden from exchange address lists")

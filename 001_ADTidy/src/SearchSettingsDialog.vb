@@ -160,13 +160,13 @@ Public Class SearchSettingsDialog
             End If
 
             'Check whether all DCs or specific DCs are going to be checked for last logons
-            If _SearchSettings.LastLogonCollectionMethod = AccountSearcher.LastLogonQueryMode.SpecifiedDCs Then
+            If _SearchSettings.LastLogonCollectionMethod = AccountSearcher.LastLogonQueryMode.SpecificDomainControllers Then
                 'Add the options to the dialog and select the correct radio button
                 InputDialog.SelectedDomainControllers.AddRange(_SearchSettings.DomainControllers)
                 ' The existing DC list is preloaded so that specific mode reopens with the earlier
                 ' selection. If the mode is neither of the two handled values, no radio is preset.
                 InputDialog.SpecificRadio.Checked = True
-            ElseIf _SearchSettings.LastLogonCollectionMethod = AccountSearcher.LastLogonQueryMode.DomainWide Then
+            ElseIf _SearchSettings.LastLogonCollectionMethod = AccountSearcher.LastLogonQueryMode.EntireDomain Then
                 'Select the radio button to get data from all DCs in the domain
                 InputDialog.LocalDomainRadio.Checked = True
             End If
@@ -179,7 +179,7 @@ Public Class SearchSettingsDialog
                 'Get the options that the user selected
                 If InputDialog.LocalDomainRadio.Checked = True Then
                     'All DCs in the local domain must be queried
-                    _SearchSettings.LastLogonCollectionMethod = AccountSearcher.LastLogonQueryMode.DomainWide
+                    _SearchSettings.LastLogonCollectionMethod = AccountSearcher.LastLogonQueryMode.EntireDomain
 
                 ElseIf InputDialog.SpecificRadio.Checked = True Then
                     'We need to look at specific DCs so empty the search settings DC list
@@ -192,7 +192,7 @@ Public Class SearchSettingsDialog
                     Next
 
                     'Set to look at specific DCs
-                    _SearchSettings.LastLogonCollectionMethod = AccountSearcher.LastLogonQueryMode.SpecifiedDCs
+                    _SearchSettings.LastLogonCollectionMethod = AccountSearcher.LastLogonQueryMode.SpecificDomainControllers
 
                 End If
 
@@ -208,10 +208,10 @@ Public Class SearchSettingsDialog
     ''' </summary>
     Private Sub UpdateDCsLbl()
         'Update the UI with the relevant DC information
-        If _SearchSettings.LastLogonCollectionMethod = AccountSearcher.LastLogonQueryMode.DomainWide Then
+        If _SearchSettings.LastLogonCollectionMethod = AccountSearcher.LastLogonQueryMode.EntireDomain Then
             DCsLbl.Text = "All DCs in the domain"
 
-        ElseIf _SearchSettings.LastLogonCollectionMethod = AccountSearcher.LastLogonQueryMode.SpecifiedDCs Then
+        ElseIf _SearchSettings.LastLogonCollectionMethod = AccountSearcher.LastLogonQueryMode.SpecificDomainControllers Then
             DCsLbl.Text = "Specific DCs in the domain"
 
         End If

@@ -21,7 +21,7 @@ Public Class Utility
             ' a Nothing icon.
             If _DomainIcon Is Nothing Then
                 Try
-                    _DomainIcon = ActiveDirectoryIcon.GetIcon(ActiveDirectoryIcon.ActiveDirectoryIconType.DomainIcon)
+                    _DomainIcon = ActiveDirectoryIcon.GetIcon(ActiveDirectoryIcon.ActiveDirectoryIconType.Domain)
                 Catch ex As Exception
                     WriteDebugEntry("Error loading domain icon: " & ex.Message)
                 End Try
@@ -38,7 +38,7 @@ Public Class Utility
         Get
             If _OUIcon Is Nothing Then
                 Try
-                    _OUIcon = ActiveDirectoryIcon.GetIcon(ActiveDirectoryIcon.ActiveDirectoryIconType.OrganizationalUnit)
+                    _OUIcon = ActiveDirectoryIcon.GetIcon(ActiveDirectoryIcon.ActiveDirectoryIconType.OU)
                 Catch ex As Exception
                     WriteDebugEntry("Error loading OU icon: " & ex.Message)
                 End Try
@@ -54,7 +54,7 @@ Public Class Utility
         Get
             If _ComputerIcon Is Nothing Then
                 Try
-                    _ComputerIcon = ActiveDirectoryIcon.GetIcon(ActiveDirectoryIcon.ActiveDirectoryIconType.ComputerIcon)
+                    _ComputerIcon = ActiveDirectoryIcon.GetIcon(ActiveDirectoryIcon.ActiveDirectoryIconType.Computer)
                 Catch ex As Exception
                     WriteDebugEntry("Error loading OU icon: " & ex.Message)
                 End Try
@@ -86,7 +86,7 @@ Public Class Utility
         Get
             If _ContainerIcon Is Nothing Then
                 Try
-                    _ContainerIcon = ActiveDirectoryIcon.GetIcon(ActiveDirectoryIcon.ActiveDirectoryIconType.closedFolder)
+                    _ContainerIcon = ActiveDirectoryIcon.GetIcon(ActiveDirectoryIcon.ActiveDirectoryIconType.Container)
                 Catch ex As Exception
                     WriteDebugEntry("Error loading container icon: " & ex.Message)
                 End Try

@@ -1,4 +1,4 @@
-Imports System.DirectoryServices
+﻿Imports System.DirectoryServices
 Imports System.Runtime.InteropServices
 Imports System.DirectoryServices.ActiveDirectory
 
@@ -24,6 +24,14 @@ Public Class ActiveDirectoryHelper
         Property LowPart() As Integer
 
     End Interface
+
+    ''' <summary>
+    ''' The ADSI LargeInteger class that implements IADsLargeInteger.
+    ''' </summary>
+    <ComImportAttribute()> _
+    <Guid("927971f5-0939-11d1-8be1-00c04fd8d503")> _
+    Public Class ADsLargeInteger
+    End Class
 
 #End Region
 
