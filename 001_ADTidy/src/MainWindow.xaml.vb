@@ -152,6 +152,12 @@ Partial Public Class MainWindow
         InitializeComponent()
     End Sub
 
+    Private Sub MainWindow_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+        CheckFilterLocation()
+        GetDomains()
+        RefreshAvailableActionSequences()
+    End Sub
+
     ''' <summary>
     ''' Rebuilds every grid column from scratch, so it is safe to call again after the settings or
     ''' the chosen attributes change. Final order is Selected, then Ping if on, then DNS if on, then
