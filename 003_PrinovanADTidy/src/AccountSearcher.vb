@@ -352,7 +352,7 @@ Public Class AccountSearcher
             End If
 
             ' Rough shape of the finished filter:
-            ' (&(&(&(samAccountType=805306368)(whenCreated<=cutoff))(!userAccountControl:...=2))(!sAMAccountName=x)).
+            ' (&(&(&(samAccountType=805306368)(whenCreated<=cutoff))(!(userAccountControl:...=2)))(!(sAMAccountName=x))).
             ' Each optional clause wraps the previous filter in another (& ... ).
             Dim strFilter As String
             Dim oldDateString As New StringBuilder
@@ -404,7 +404,7 @@ Public Class AccountSearcher
 
                 'Filter expression for user who doesn't want to see disabled accounts from the
                 'search results
-                strFilter = strFilter.Insert(0, "(&") & "(!userAccountControl:1.2.840.113556.1.4.803:=2))"
+                strFilter = strFilter.Insert(0, "(&") & "(!(userAccountControl:1.2.840.113556.1.4.803:=2)))"
 
             End If
 
@@ -412,7 +412,7 @@ Public Class AccountSearcher
             For Each ExAcct As String In Me.ExcludedAccounts
 
                 'Add the current user filter to the LDAP string
-                strFilter = strFilter.Insert(0, "(&") & "(!sAMAccountName=" & ExAcct & "))"
+                strFilter = strFilter.Insert(0, "(&") & "(!(sAMAccountName=" & ExAcct & ")))"
 
             Next
 
@@ -914,8 +914,7 @@ Public Class AccountSearcher
 
         If UserSearchResult.Properties.Contains("whenCreated") Then
 
-            ' The text ".0Z" is removed before parsing, then the value is converted to local time.
-            UserAccount.CreatedOn = Date.Parse(CStr(UserSearchResult.Properties("whenCreated")(0)).Replace(".0Z", String.Empty)).ToLocalTime
+            UserAccount.CreatedOn = GetWhenCreated(UserSearchResult)
 
         End If
 
@@ -953,7 +952,7 @@ Public Class AccountSearcher
 
         If ComputerSearchResult.Properties.Contains("whenCreated") Then
 
-            ComputerAccount.CreatedOn = Date.Parse(CStr(ComputerSearchResult.Properties("whenCreated")(0)).Replace(".0Z", String.Empty)).ToLocalTime
+            ComputerAccount.CreatedOn = GetWhenCreated(ComputerSearchResult)
 
         End If
 
@@ -966,6 +965,25 @@ Public Class AccountSearcher
         ComputerAccount.LastLogon = GetComputerLastLogonTime(ComputerSearchResult)
 
         Return ComputerAccount
+
+    End Function
+
+    ''' <summary>
+    ''' whenCreated comes back as a DateTime, or as LDAP generalized time text such as
+    ''' 20200101000000.0Z, which names a UTC time. Either is returned in local time.
+    ''' </summary>
+    Private Shared Function GetWhenCreated(ByVal Result As SearchResult) As Date
+
+        Dim WhenCreated As String = CStr(Result.Properties("whenCreated")(0)).Replace(".0Z", String.Empty)
+        Dim Created As Date
+
+        If Not Date.TryParseExact(WhenCreated, "yyyyMMddHHmmss", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.AssumeUniversal Or Globalization.DateTimeStyles.AdjustToUniversal, Created) Then
+
+            Created = Date.Parse(WhenCreated)
+
+        End If
+
+        Return Created.ToLocalTime
 
     End Function
 
