@@ -1,0 +1,116 @@
+Imports System.Collections.Concurrent
+Imports System.Reflection
+Imports System.Threading
+
+''' <summary>
+''' Test helpers: every test body runs on one long-lived UI thread, and modal forms (message boxes
+''' and dialogs) that open meanwhile are handed to a responder that closes them.
+''' </summary>
+Friend Module Ui
+
+    Private ReadOnly Work As New BlockingCollection(Of Action)
+    Private ReadOnly Worker As Thread = StartWorker()
+
+    Private Function StartWorker() As Thread
+        Dim t As New Thread(Sub()
+                                For Each job As Action In Work.GetConsumingEnumerable()
+                                    job()
+                                Next
+                            End Sub)
+        t.IsBackground = True
+        t.SetApartmentState(ApartmentState.STA)
+        t.Start()
+        Return t
+    End Function
+
+    ''' <summary>Runs body on the UI thread and rethrows what it threw.</summary>
+    Sub Run(ByVal body As Action)
+        Dim failure As Exception = Nothing
+        Dim done As New ManualResetEventSlim
+        Work.Add(Sub()
+                     Try
+                         body()
+                     Catch ex As Exception
+                         failure = ex
+                     Finally
+                         done.Set()
+                     End Try
+                 End Sub)
+        If Not done.Wait(TimeSpan.FromMinutes(2)) Then Throw New TimeoutException("UI test body did not finish")
+        If failure IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(failure).Throw()
+    End Sub
+
+    ''' <summary>
+    ''' Runs body (on the UI thread); each modal form opened meanwhile is passed once to respond,
+    ''' which must close it. Returns the titles of the modal forms seen, in order. A message box's
+    ''' text is added after its title as "title: text".
+    ''' </summary>
+    Function WithModals(ByVal body As Action, ByVal respond As Action(Of Form)) As List(Of String)
+        Dim seen As New List(Of Form)
+        Dim titles As New List(Of String)
+        Using timer As New Windows.Forms.Timer With {.Interval = 50}
+            AddHandler timer.Tick, Sub()
+                                       For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                           If f.Modal AndAlso f.Visible AndAlso Not seen.Contains(f) Then
+                                               seen.Add(f)
+                                               titles.Add(Describe(f))
+                                               f.BeginInvoke(Sub() respond(f))
+                                           End If
+                                       Next
+                                   End Sub
+            timer.Start()
+            body()
+            timer.Stop()
+        End Using
+        Return titles
+    End Function
+
+    ''' <summary>Closes every modal form with DialogResult OK (Yes for a Yes/No message box).</summary>
+    Function WithModals(ByVal body As Action) As List(Of String)
+        Return WithModals(body, Sub(f) Answer(f, DialogResult.Yes))
+    End Function
+
+    ''' <summary>Closes a message box with the button for result, or any other form with it.</summary>
+    Sub Answer(ByVal f As Form, ByVal result As DialogResult)
+        If IsMessageBox(f) AndAlso result = DialogResult.Yes AndAlso Not Buttons(f).Any(Function(b) b.DialogResult = DialogResult.Yes) Then result = DialogResult.OK
+        f.DialogResult = result
+    End Sub
+
+    Function IsMessageBox(ByVal f As Form) As Boolean
+        Return f.GetType.Name = "MessageBoxForm"
+    End Function
+
+    Private Function Describe(ByVal f As Form) As String
+        If Not IsMessageBox(f) Then Return f.Text
+        Dim message As Object = f.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(f)
+        Return f.Text & ": " & CStr(message)
+    End Function
+
+    Function Buttons(ByVal f As Control) As IEnumerable(Of Button)
+        Return f.Controls.OfType(Of Button).Concat(f.Controls.Cast(Of Control).SelectMany(Function(c) Buttons(c)))
+    End Function
+
+    ''' <summary>Waits on the UI thread, keeping its messages flowing, until done returns True.</summary>
+    Sub WaitUntil(ByVal done As Func(Of Boolean), Optional ByVal seconds As Integer = 60)
+        Dim limit As Date = Now.AddSeconds(seconds)
+        Do Until done()
+            If Now > limit Then Throw New TimeoutException("condition not met in " & seconds & " s")
+            Application.DoEvents()
+            Thread.Sleep(20)
+        Loop
+    End Sub
+
+    ''' <summary>Calls a private or friend method of obj, as the program's own code calls it.</summary>
+    Function Invoke(ByVal obj As Object, ByVal name As String, ParamArray args As Object()) As Object
+        Return obj.GetType.GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(obj, args)
+    End Function
+
+    ''' <summary>Reads a private property or field of obj.</summary>
+    Function GetMember(ByVal obj As Object, ByVal name As String) As Object
+        Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
+        Dim p As PropertyInfo = obj.GetType.GetProperty(name, flags)
+        If p IsNot Nothing Then Return p.GetValue(obj)
+        Return obj.GetType.GetField(name, flags).GetValue(obj)
+    End Function
+
+End Module
