@@ -2,6 +2,9 @@ Imports System.Collections.Concurrent
 Imports System.Reflection
 Imports System.Threading
 
+' The tests share one UI thread, the stand-ins and the program's saved settings, so they run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Test helpers: every test body runs on one long-lived UI thread, and modal forms (message boxes
 ''' and dialogs) that open meanwhile are handed to a responder that closes them.
