@@ -45,21 +45,26 @@ Friend Module Ui
 
     ''' <summary>
     ''' Runs body (on the UI thread); each modal form opened meanwhile is passed once to respond,
-    ''' which must close it. Returns the titles of the modal forms seen, in order. A message box's
-    ''' text is added after its title as "title: text".
+    ''' which must close it (or open another modal form first). Returns the titles of the modal
+    ''' forms seen, in order; a message box's text is added after its title as "title: text".
     ''' </summary>
     Function WithModals(ByVal body As Action, ByVal respond As Action(Of Form)) As List(Of String)
         Dim seen As New List(Of Form)
         Dim titles As New List(Of String)
+        Dim candidate As Form = Nothing
         Using timer As New Windows.Forms.Timer With {.Interval = 50}
+            ' Only the innermost modal form is answered, once it has stood for two ticks: a dialog
+            ' whose Load shows a message box is answered after that box.
             AddHandler timer.Tick, Sub()
-                                       For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                           If f.Modal AndAlso f.Visible AndAlso Not seen.Contains(f) Then
-                                               seen.Add(f)
-                                               titles.Add(Describe(f))
-                                               f.BeginInvoke(Sub() respond(f))
-                                           End If
-                                       Next
+                                       Dim top As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Modal AndAlso f.Visible)
+                                       If top Is Nothing OrElse seen.Contains(top) Then Return
+                                       If top IsNot candidate Then
+                                           candidate = top
+                                           Return
+                                       End If
+                                       seen.Add(top)
+                                       titles.Add(Describe(top))
+                                       top.BeginInvoke(Sub() respond(top))
                                    End Sub
             timer.Start()
             body()
@@ -92,6 +97,12 @@ Friend Module Ui
     Function Buttons(ByVal f As Control) As IEnumerable(Of Button)
         Return f.Controls.OfType(Of Button).Concat(f.Controls.Cast(Of Control).SelectMany(Function(c) Buttons(c)))
     End Function
+
+    ''' <summary>Types path into Mono's open or save file dialog f and clicks its Save or Open button.</summary>
+    Sub ChooseFile(ByVal f As Form, ByVal path As String)
+        f.Controls.OfType(Of ComboBox).Last(Function(c) c.GetType Is GetType(ComboBox)).Text = path
+        Buttons(f).First(Function(b) b.Text = "Save" OrElse b.Text = "Open").PerformClick()
+    End Sub
 
     ''' <summary>Waits on the UI thread, keeping its messages flowing, until done returns True.</summary>
     Sub WaitUntil(ByVal done As Func(Of Boolean), Optional ByVal seconds As Integer = 60)
