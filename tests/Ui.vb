@@ -73,14 +73,13 @@ Friend Module Ui
         Return titles
     End Function
 
-    ''' <summary>Closes every modal form with DialogResult OK (Yes for a Yes/No message box).</summary>
+    ''' <summary>Closes every modal form with DialogResult Yes (message boxes of OK alone ignore it).</summary>
     Function WithModals(ByVal body As Action) As List(Of String)
         Return WithModals(body, Sub(f) Answer(f, DialogResult.Yes))
     End Function
 
-    ''' <summary>Closes a message box with the button for result, or any other form with it.</summary>
+    ''' <summary>Closes a message box or any other modal form with result.</summary>
     Sub Answer(ByVal f As Form, ByVal result As DialogResult)
-        If IsMessageBox(f) AndAlso result = DialogResult.Yes AndAlso Not Buttons(f).Any(Function(b) b.DialogResult = DialogResult.Yes) Then result = DialogResult.OK
         f.DialogResult = result
     End Sub
 
@@ -94,14 +93,10 @@ Friend Module Ui
         Return f.Text & ": " & CStr(message)
     End Function
 
-    Function Buttons(ByVal f As Control) As IEnumerable(Of Button)
-        Return f.Controls.OfType(Of Button).Concat(f.Controls.Cast(Of Control).SelectMany(Function(c) Buttons(c)))
-    End Function
-
     ''' <summary>Types path into Mono's open or save file dialog f and clicks its Save or Open button.</summary>
     Sub ChooseFile(ByVal f As Form, ByVal path As String)
         f.Controls.OfType(Of ComboBox).Last(Function(c) c.GetType Is GetType(ComboBox)).Text = path
-        Buttons(f).First(Function(b) b.Text = "Save" OrElse b.Text = "Open").PerformClick()
+        f.Controls.OfType(Of Button).First(Function(b) b.Text = "Save" OrElse b.Text = "Open").PerformClick()
     End Sub
 
     ''' <summary>Waits on the UI thread, keeping its messages flowing, until done returns True.</summary>

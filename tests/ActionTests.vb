@@ -1,0 +1,108 @@
+Imports ADTidy
+Imports Prinovan.ADTidy
+
+''' <summary>
+''' Performing actions. Mono has no System.DirectoryServices.ActiveDirectory, so an action's bind to
+''' the domain fails here and shows its own error in the progress log; on Windows it runs.
+''' </summary>
+Public Class ActionTests
+
+    ''' <summary>Shows a MainForm whose grid holds the named user accounts, none ticked.</summary>
+    Private Shared Function MainFormWithAccounts(ParamArray names As String()) As MainForm
+        Dim frm As MainForm = DialogTests.OpenMainForm()
+        Ui.Invoke(frm, "ShowResultsInGrid", names.ToDictionary(Function(n) n, Function(n) New Account With {.AccountName = n}))
+        Return frm
+    End Function
+
+    ''' <summary>Waits for an ActionProgressForm's action to finish, then closes it.</summary>
+    Private Shared Sub CloseWhenFinished(ByVal progress As ActionProgressForm)
+        Ui.WaitUntil(Function() progress.CancelBtn.Text = "Close")
+        progress.CancelBtn.PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub ActionAsksForAnActionTickedAccountsAndConfirmation()
+        Ui.Run(Sub()
+                   Using frm As MainForm = MainFormWithAccounts("alice", "bob")
+                       Dim titles As List(Of String) = Ui.WithModals(Sub() frm.ActionBtn.PerformClick())
+                       frm.ActionsCbo.SelectedIndex = frm.ActionsCbo.Items.Cast(Of Object).ToList.FindIndex(Function(a) TypeOf a Is AccountDisableAction)
+                       titles.AddRange(Ui.WithModals(Sub() frm.ActionBtn.PerformClick()))
+                       frm.ResultsDGV.Rows(0).Cells("SelectedCol").Value = True
+                       titles.AddRange(Ui.WithModals(Sub() frm.ActionBtn.PerformClick(), Sub(f) Ui.Answer(f, DialogResult.No)))
+                       Assert.Equal({"No Action Selected", "No Accounts Selected", "Confirm Action"}, titles.Select(Function(t) t.Split(":"c)(0)))
+                       Assert.Contains("on 1 account(s)", titles(2))
+                   End Using
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ProgressFormLogsTheActionAndSavesTheLog()
+        Dim logFile As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid.ToString & ".txt")
+        Ui.Run(Sub()
+                   Dim action As New AccountDisableAction With {.TargetAccounts = New Dictionary(Of String, String) From {{"bob", "Never"}}}
+                   Using progress As New ActionProgressForm With {.SpecifiedAction = action}
+                       progress.Show()
+                       Ui.WaitUntil(Function() progress.CancelBtn.Text = "Close")
+                       Ui.WithModals(Sub() progress.SaveBtn.PerformClick(), Sub(f) Ui.ChooseFile(f, logFile))
+                       Assert.Equal("Operation Complete", progress.Text)
+                   End Using
+               End Sub)
+        Dim log As String = IO.File.ReadAllText(logFile)
+        Assert.Contains("ERROR: The following error was encountered whilst attempting to bind to the domain", log)
+        Assert.Contains("Operation complete - 0 accounts modified", log)
+    End Sub
+
+    ''' <summary>An action that runs until it is cancelled.</summary>
+    Private Class ActionUntilCancelled
+        Inherits AccountAction
+        Public Overrides ReadOnly Property Type As AccountActionType = AccountActionType.Disable
+        Public Overrides Sub PerformAction()
+            Do Until Cancelled
+                Threading.Thread.Sleep(20)
+            Loop
+            OnCompleted(Me, True, 0)
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub CancellingTheActionIsConfirmedAndLogged()
+        Ui.Run(Sub()
+                   Using progress As New ActionProgressForm With {.SpecifiedAction = New ActionUntilCancelled}
+                       progress.Show()
+                       Dim titles As List(Of String) = Ui.WithModals(Sub() progress.CancelBtn.PerformClick())
+                       Ui.WaitUntil(Function() progress.CancelBtn.Text = "Close")
+                       Assert.Equal("Cancel Operation", titles.Single.Split(":"c)(0))
+                       Assert.True(progress.Cancelled)
+                       Assert.Contains("Operation cancelled by user - 0 accounts modified.", progress.LogBox.Text)
+                   End Using
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub MultipleActionsRunInTurnAndClearTheTicks()
+        Ui.Run(Sub()
+                   Using frm As MainForm = MainFormWithAccounts("alice", "bob")
+                       frm.SelectBtn.PerformClick()
+                       Dim targets As Dictionary(Of String, String) = Nothing
+                       Dim titles As List(Of String) = Ui.WithModals(
+                           Sub() frm.MultipleActionsBtn.PerformClick(),
+                           Sub(f)
+                               If TypeOf f Is MultipleActionsForm Then
+                                   Dim dlg As MultipleActionsForm = DirectCast(f, MultipleActionsForm)
+                                   targets = dlg.SelectedAccounts
+                                   ' Adding goes through MainForm.ConfigureSelectedAction, which needs
+                                   ' System.DirectoryServices.ActiveDirectory; the list is filled here.
+                                   dlg.ActionsListbox.Items.AddRange({New AccountEnableAction With {.TargetAccounts = targets}, New AccountDisableAction With {.TargetAccounts = targets}})
+                                   dlg.OKBtn.PerformClick()
+                               Else
+                                   CloseWhenFinished(DirectCast(f, ActionProgressForm))
+                               End If
+                           End Sub)
+                       Assert.Equal({"alice", "bob"}, targets.Keys)
+                       Assert.Equal(3, titles.Count)
+                       Assert.All(frm.ResultsDGV.Rows.Cast(Of DataGridViewRow), Sub(r) Assert.False(CBool(r.Cells("SelectedCol").Value)))
+                   End Using
+               End Sub)
+    End Sub
+
+End Class
