@@ -14,12 +14,6 @@ Public Class ActionTests
         Return frm
     End Function
 
-    ''' <summary>Waits for an ActionProgressForm's action to finish, then closes it.</summary>
-    Private Shared Sub CloseWhenFinished(ByVal progress As ActionProgressForm)
-        Ui.WaitUntil(Function() progress.CancelBtn.Text = "Close")
-        progress.CancelBtn.PerformClick()
-    End Sub
-
     <Fact>
     Public Sub ActionAsksForAnActionTickedAccountsAndConfirmation()
         Ui.Run(Sub()
@@ -65,41 +59,39 @@ Public Class ActionTests
     End Class
 
     <Fact>
-    Public Sub CancellingTheActionIsConfirmedAndLogged()
-        Ui.Run(Sub()
-                   Using progress As New ActionProgressForm With {.SpecifiedAction = New ActionUntilCancelled}
-                       progress.Show()
-                       Dim titles As List(Of String) = Ui.WithModals(Sub() progress.CancelBtn.PerformClick())
-                       Ui.WaitUntil(Function() progress.CancelBtn.Text = "Close")
-                       Assert.Equal("Cancel Operation", titles.Single.Split(":"c)(0))
-                       Assert.True(progress.Cancelled)
-                       Assert.Contains("Operation cancelled by user - 0 accounts modified.", progress.LogBox.Text)
-                   End Using
-               End Sub)
-    End Sub
-
-    <Fact>
     Public Sub MultipleActionsRunInTurnAndClearTheTicks()
         Ui.Run(Sub()
                    Using frm As MainForm = MainFormWithAccounts("alice", "bob")
                        frm.SelectBtn.PerformClick()
-                       Dim targets As Dictionary(Of String, String) = Nothing
+                       Dim actions As AccountAction() = {New ActionUntilCancelled, New ActionUntilCancelled}
+                       Dim logs As New List(Of String)
                        Dim titles As List(Of String) = Ui.WithModals(
                            Sub() frm.MultipleActionsBtn.PerformClick(),
                            Sub(f)
                                If TypeOf f Is MultipleActionsForm Then
                                    Dim dlg As MultipleActionsForm = DirectCast(f, MultipleActionsForm)
-                                   targets = dlg.SelectedAccounts
                                    ' Adding goes through MainForm.ConfigureSelectedAction, which needs
                                    ' System.DirectoryServices.ActiveDirectory; the list is filled here.
-                                   dlg.ActionsListbox.Items.AddRange({New AccountEnableAction With {.TargetAccounts = targets}, New AccountDisableAction With {.TargetAccounts = targets}})
+                                   For Each action As AccountAction In actions
+                                       action.TargetAccounts = dlg.SelectedAccounts
+                                   Next
+                                   dlg.ActionsListbox.Items.AddRange(actions)
                                    dlg.OKBtn.PerformClick()
+                               ElseIf TypeOf f Is ActionProgressForm Then
+                                   ' Each action is cancelled; the form then asks whether to go on.
+                                   Dim progress As ActionProgressForm = DirectCast(f, ActionProgressForm)
+                                   progress.CancelBtn.PerformClick()
+                                   Ui.WaitUntil(Function() progress.CancelBtn.Text = "Close")
+                                   logs.Add(progress.LogBox.Text)
+                                   progress.CancelBtn.PerformClick()
                                Else
-                                   CloseWhenFinished(DirectCast(f, ActionProgressForm))
+                                   Ui.Answer(f, DialogResult.Yes)
                                End If
                            End Sub)
-                       Assert.Equal({"alice", "bob"}, targets.Keys)
-                       Assert.Equal(3, titles.Count)
+                       Assert.All(actions, Sub(a) Assert.Equal({"alice", "bob"}, a.TargetAccounts.Keys))
+                       Assert.Equal(2, titles.Where(Function(t) t.StartsWith("Cancel Operation")).Count)
+                       Assert.Equal(2, titles.Where(Function(t) t.StartsWith("Continue With Remaining Actions")).Count)
+                       Assert.All(logs, Sub(log) Assert.Contains("Operation cancelled by user - 0 accounts modified.", log))
                        Assert.All(frm.ResultsDGV.Rows.Cast(Of DataGridViewRow), Sub(r) Assert.False(CBool(r.Cells("SelectedCol").Value)))
                    End Using
                End Sub)
