@@ -38,8 +38,8 @@ Friend Class AdTreeViewForm
             ' corp.example.com becomes DC=corp,DC=example,DC=com
             Dim DomainPath As String = "DC=" & DomainName.Replace(".", ",DC=")
             Using Root As DirectoryEntry = GetEntry(DomainPath)
-                ' Reading the native object makes the bind happen now, so a failure is shown here.
-                Dim NativeObject As Object = Root.NativeObject
+                ' Reading the entry's properties makes the bind happen now, so a failure is shown here.
+                Root.RefreshCache()
             End Using
             AddContainerNode(ContainerTree.Nodes, DomainName, DomainPath).Expand()
         Catch ex As Exception
