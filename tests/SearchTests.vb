@@ -123,8 +123,10 @@ Public Class SearchTests
                    Using frm As MainForm = OpenWithSettings(Sample)
                        Dim titles As List(Of String) = Ui.WithModals(
                            Sub()
-                               ' Until this thread pumps messages the search waits for it to show its first progress.
+                               ' The search thread marks itself running, then waits for this thread to
+                               ' pump messages to show its first progress.
                                frm.SearchBtn.PerformClick()
+                               Threading.SpinWait.SpinUntil(Function() CBool(Ui.GetMember(Ui.GetMember(frm, "Searcher"), "IsSearching")))
                                Assert.False(frm.ExitToolStripMenuItem.Enabled)
                                frm.MainCancelBtn.PerformClick()
                                frm.Close()

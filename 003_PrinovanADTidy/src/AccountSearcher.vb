@@ -228,17 +228,14 @@ Public Class AccountSearcher
     ''' </summary>
     Public Sub GetSearchResultsAsync()
 
-        ' IsSearching is set, and an earlier cancel cleared, before the new thread starts, so a
-        ' cancel or an Exit that comes at once is not lost. IsSearching is cleared in DoSearch's
-        ' Finally block.
+        ' IsSearching is only set once DoSearch is running on the new thread, and it is cleared in
+        ' DoSearch's Finally block.
         If Me.IsSearching Then
 
             Throw New ApplicationException("Already performing a search, please wait until this search is complete")
 
         Else
 
-            Me._IsSearching = True
-            _Cancelled = False
             Dim searchThread As New Threading.Thread(AddressOf Me.DoSearch)
             searchThread.Start()
 
@@ -278,6 +275,9 @@ Public Class AccountSearcher
     ''' through the Finally block that clears IsSearching.
     ''' </summary>
     Private Sub DoSearch()
+
+        Me._IsSearching = True
+        _Cancelled = False
 
         Dim warnings As New StringBuilder
         ' Read by the outer Catch so the error message names the DC being queried. It keeps this
