@@ -37,7 +37,7 @@ Public Class ActionTests
                    Using progress As New ActionProgressForm With {.SpecifiedAction = action}
                        progress.Show()
                        Ui.WaitUntil(Function() progress.CancelBtn.Text = "Close")
-                       Ui.WithModals(Sub() progress.SaveBtn.PerformClick(), Sub(f) Ui.ChooseFile(f, logFile))
+                       Ui.WithModals(Sub() progress.SaveBtn.PerformClick(), Sub(f) Jobs.ChooseFile(f, logFile))
                        Assert.Equal("Operation Complete", progress.Text)
                    End Using
                End Sub)

@@ -93,12 +93,6 @@ Friend Module Ui
         Return f.Text & ": " & CStr(message)
     End Function
 
-    ''' <summary>Types path into Mono's open or save file dialog f and clicks its Save or Open button.</summary>
-    Sub ChooseFile(ByVal f As Form, ByVal path As String)
-        f.Controls.OfType(Of ComboBox).Last(Function(c) c.GetType Is GetType(ComboBox)).Text = path
-        f.Controls.OfType(Of Button).First(Function(b) b.Text = "Save" OrElse b.Text = "Open").PerformClick()
-    End Sub
-
     ''' <summary>Waits on the UI thread, keeping its messages flowing, until done returns True.</summary>
     Sub WaitUntil(ByVal done As Func(Of Boolean), Optional ByVal seconds As Integer = 60)
         Dim limit As Date = Now.AddSeconds(seconds)

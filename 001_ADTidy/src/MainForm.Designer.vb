@@ -239,7 +239,6 @@ Partial Class MainForm
         Me.ViewToolStripMenuItem.Name = "ViewToolStripMenuItem"
         Me.ViewToolStripMenuItem.Size = New System.Drawing.Size(44, 20)
         Me.ViewToolStripMenuItem.Text = "View"
-        Me.ViewToolStripMenuItem.Visible = False
         '
         'SelectColumnsToolStripMenuItem
         '
