@@ -1,4 +1,4 @@
-﻿Imports System.DirectoryServices
+Imports System.DirectoryServices
 Imports System.Runtime.InteropServices
 Imports System.DirectoryServices.ActiveDirectory
 
