@@ -28,4 +28,31 @@ Public Class DebugLogTests
         End Using
     End Sub
 
+    ''' <summary>The search, update and UI threads write to the log at the same time; no entry is lost.</summary>
+    <Fact>
+    Public Sub EntriesFromSeveralThreadsAllReachTheLog()
+        Dim home As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Dim titles As List(Of String) = Nothing
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", home)
+        ADTidy.Utility.DebugModeEnabled = True
+        Try
+            Ui.Run(Sub() titles = Ui.WithModals(
+                       Sub()
+                           Dim writers As Task = Task.WhenAll(Enumerable.Range(0, 8).Select(
+                               Function(t) Task.Run(Sub()
+                                                        For i As Integer = 1 To 25
+                                                            ADTidy.Utility.WriteDebugEntry("entry " & t & "." & i)
+                                                        Next
+                                                    End Sub)))
+                           Ui.WaitUntil(Function() writers.IsCompleted)
+                       End Sub))
+            Assert.Empty(titles)
+            Assert.Equal(200, File.ReadAllLines(Path.Combine(home, "PrinoVan", "ADTidy", "ADTidyDebug.txt")).Length)
+        Finally
+            ADTidy.Utility.DebugModeEnabled = False
+            Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Nothing)
+            Directory.Delete(home, True)
+        End Try
+    End Sub
+
 End Class

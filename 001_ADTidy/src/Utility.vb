@@ -118,6 +118,8 @@ Public Class Utility
     ''' </summary>
     Public Shared DebugModeEnabled As Boolean = False
 
+    Private Shared ReadOnly DebugLogLock As New Object
+
     Friend Shared Sub WriteDebugEntry(ByVal message As String)
         If DebugModeEnabled = False Then
             Exit Sub
@@ -131,8 +133,11 @@ Public Class Utility
         Try
             ' The last argument True appends one line per call: local time, " - ", then the
             ' trimmed message. A failure shows a message box instead of throwing, so every failed
-            ' entry raises its own box.
-            My.Computer.FileSystem.WriteAllText(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "PrinoVan\ADTidy\ADTidyDebug.txt"), Now.ToString & " - " & message.Trim & vbNewLine, True)
+            ' entry raises its own box. The search, update and action threads write here too, so
+            ' one write at a time.
+            SyncLock DebugLogLock
+                My.Computer.FileSystem.WriteAllText(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "PrinoVan\ADTidy\ADTidyDebug.txt"), Now.ToString & " - " & message.Trim & vbNewLine, True)
+            End SyncLock
         Catch ex As Exception
             MessageBox.Show("Error writing to debug log file: " & ex.Message, "Unable To Write To Debug Log", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
