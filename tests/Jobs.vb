@@ -51,6 +51,9 @@ Friend Module Jobs
 
     ''' <summary>Types path into the file name box of Mono's open or save dialog and presses its button.</summary>
     Sub ChooseFile(ByVal f As Form, ByVal path As String)
+        ' Mono's dialogs start in the folder last used, else the desktop folder, and refuse to
+        ' take a path while that folder is missing, as it is on a new machine.
+        IO.Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory))
         f.Controls.OfType(Of ComboBox).Single(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = path
         Press(f, "Save", "Open")
     End Sub
