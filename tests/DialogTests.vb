@@ -6,20 +6,10 @@ Imports Prinovan.ADTidy
 ''' </summary>
 Public Class DialogTests
 
-    ''' <summary>Shows a MainForm, closing the start-up domain warning Mono gives.</summary>
-    Friend Shared Function OpenMainForm() As MainForm
-        Dim frm As New MainForm
-        Ui.WithModals(Sub()
-                          frm.Show()
-                          Ui.WaitUntil(Function() frm.Visible)
-                      End Sub)
-        Return frm
-    End Function
-
     <Fact>
     Public Sub SearchSettingsFollowInTheMainLabels()
         Ui.Run(Sub()
-                   Using frm As MainForm = OpenMainForm()
+                   Using frm As MainForm = Jobs.OpenMainForm()
                        Dim titles As List(Of String) = Ui.WithModals(
                            Sub() frm.EditSearchBtn.PerformClick(),
                            Sub(f)
@@ -59,7 +49,7 @@ Public Class DialogTests
     <Fact>
     Public Sub HelpButtonShowsThatPartsHelpText()
         Ui.Run(Sub()
-                   Using frm As MainForm = OpenMainForm()
+                   Using frm As MainForm = Jobs.OpenMainForm()
                        Dim summary As String = Nothing
                        Dim description As String = Nothing
                        Ui.WithModals(Sub() frm.ActionHelpBtn.PerformClick(),
@@ -78,7 +68,7 @@ Public Class DialogTests
     <Fact>
     Public Sub AboutShowsTheProgramVersion()
         Ui.Run(Sub()
-                   Using frm As MainForm = OpenMainForm()
+                   Using frm As MainForm = Jobs.OpenMainForm()
                        Dim version As String = Nothing
                        Ui.WithModals(Sub() frm.AboutToolStripMenuItem.PerformClick(),
                                      Sub(f)
@@ -93,7 +83,7 @@ Public Class DialogTests
     <Fact>
     Public Sub SelectColumnsHidesUntickedColumnsOnOkOnly()
         Ui.Run(Sub()
-                   Using frm As MainForm = OpenMainForm()
+                   Using frm As MainForm = Jobs.OpenMainForm()
                        Dim listed As New List(Of String)
                        For Each result As DialogResult In {DialogResult.Cancel, DialogResult.OK}
                            Ui.WithModals(Sub() frm.SelectColumnsToolStripMenuItem.PerformClick(),

@@ -32,6 +32,16 @@ Friend Module Jobs
         Return titles
     End Function
 
+    ''' <summary>Shows a MainForm, closing the start-up domain warning Mono gives.</summary>
+    Function OpenMainForm() As ADTidy.MainForm
+        Dim frm As New ADTidy.MainForm
+        Ui.WithModals(Sub()
+                          frm.Show()
+                          Ui.WaitUntil(Function() frm.Visible)
+                      End Sub)
+        Return frm
+    End Function
+
     ''' <summary>Clicks the first button of f found with one of these texts, tried in order.</summary>
     Sub Press(ByVal f As Form, ParamArray texts As String())
         Dim buttons As IEnumerable(Of Button) = f.Controls.OfType(Of Button)()

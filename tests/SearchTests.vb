@@ -43,11 +43,8 @@ Public Class SearchTests
 
     ''' <summary>Opens MainForm and loads a settings file through its own LoadSettings (on the UI thread).</summary>
     Private Shared Function OpenWithSettings(ByVal xml As String) As MainForm
-        Dim frm As New MainForm
-        Ui.WithModals(Sub()
-                          frm.Show()
-                          Ui.Invoke(frm, "LoadSettings", xml)
-                      End Sub)
+        Dim frm As MainForm = Jobs.OpenMainForm()
+        Ui.WithModals(Sub() Ui.Invoke(frm, "LoadSettings", xml))
         Return frm
     End Function
 
