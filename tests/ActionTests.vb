@@ -33,26 +33,54 @@ Public Class ActionTests
     Public Sub ProgressFormLogsTheActionAndSavesTheLog()
         Dim logFile As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid.ToString & ".txt")
         Ui.Run(Sub()
-                   Dim action As New AccountDisableAction With {.TargetAccounts = New Dictionary(Of String, String) From {{"bob", "Never"}}}
+                   Dim action As New TestAction
                    Using progress As New ActionProgressForm With {.SpecifiedAction = action}
                        progress.Show()
+                       ' Mono's TextBox can fail when text arrives before it is first shown.
+                       Ui.WaitUntil(Function() progress.LogBox.Visible)
+                       action.Go.Set()
                        Ui.WaitUntil(Function() progress.CancelBtn.Text = "Close")
                        Ui.WithModals(Sub() progress.SaveBtn.PerformClick(), Sub(f) Jobs.ChooseFile(f, logFile))
                        Assert.Equal("Operation Complete", progress.Text)
                    End Using
                End Sub)
         Dim log As String = IO.File.ReadAllText(logFile)
-        Assert.Contains("ERROR: The following error was encountered whilst attempting to bind to the domain", log)
-        Assert.Contains("Operation complete - 0 accounts modified", log)
+        Assert.Contains(" bob is now disabled", log)
+        Assert.Contains(" WARNING: carol could not be found", log)
+        Assert.Contains(" ERROR: the domain did not answer", log)
+        Assert.Contains("Operation complete - 1 accounts modified", log)
     End Sub
 
-    ''' <summary>An action that runs until it is cancelled.</summary>
-    Private Class ActionUntilCancelled
+    <Fact>
+    Public Sub ActionReportsWhenItCannotBindToTheDomain()
+        ' Without System.DirectoryServices.ActiveDirectory (Mono) every action ends here.
+        Dim action As New AccountDisableAction With {.TargetAccounts = New Dictionary(Of String, String) From {{"bob", "Never"}}}
+        Dim errors As New List(Of String)
+        Dim outcome As String = Nothing
+        AddHandler action.ProgressUpdated, Sub(s, e) errors.Add(e.ErrorDetails)
+        AddHandler action.Completed, Sub(s, cancelled, modified) outcome = cancelled & " " & modified
+        action.PerformAction()
+        Assert.StartsWith("The following error was encountered whilst attempting to bind to the domain: ", errors.Single())
+        Assert.Equal("False 0", outcome)
+    End Sub
+
+    ''' <summary>
+    ''' An action that waits until the test lets it go, then reports a line of each kind and ends
+    ''' having modified one account; or, cancelled first, ends as cancelled.
+    ''' </summary>
+    Private Class TestAction
         Inherits AccountAction
+        Public ReadOnly Go As New Threading.ManualResetEventSlim
         Public Overrides ReadOnly Property Type As AccountActionType = AccountActionType.Disable
         Public Overrides Sub PerformAction()
             Do Until Cancelled
-                Threading.Thread.Sleep(20)
+                If Go.Wait(20) Then
+                    OnProgressUpdated(Me, New AccountActionEventArgs("bob is now disabled", String.Empty, String.Empty))
+                    OnProgressUpdated(Me, New AccountActionEventArgs(String.Empty, "carol could not be found", String.Empty))
+                    OnProgressUpdated(Me, New AccountActionEventArgs(String.Empty, String.Empty, "the domain did not answer"))
+                    OnCompleted(Me, False, 1)
+                    Return
+                End If
             Loop
             OnCompleted(Me, True, 0)
         End Sub
@@ -63,7 +91,7 @@ Public Class ActionTests
         Ui.Run(Sub()
                    Using frm As MainForm = MainFormWithAccounts("alice", "bob")
                        frm.SelectBtn.PerformClick()
-                       Dim actions As AccountAction() = {New ActionUntilCancelled, New ActionUntilCancelled}
+                       Dim actions As AccountAction() = {New TestAction, New TestAction}
                        Dim logs As New List(Of String)
                        Dim titles As List(Of String) = Ui.WithModals(
                            Sub() frm.MultipleActionsBtn.PerformClick(),
