@@ -10,7 +10,7 @@ Public Class ActionTests
     ''' <summary>Shows a MainForm whose grid holds the named user accounts, none ticked.</summary>
     Private Shared Function MainFormWithAccounts(ParamArray names As String()) As MainForm
         Dim frm As MainForm = Jobs.OpenMainForm()
-        Ui.Invoke(frm, "ShowResultsInGrid", names.ToDictionary(Function(n) n, Function(n) New Account With {.AccountName = n}))
+        Jobs.ShowUsers(frm, names.Select(Function(n) New Account With {.AccountName = n}).ToArray())
         Return frm
     End Function
 
