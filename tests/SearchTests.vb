@@ -82,6 +82,14 @@ Public Class SearchTests
     End Function
 
     <Fact>
+    Public Sub LargestFileTimeReadsAsNoDate()
+        ' alice's accountExpires holds the largest Int64, the directory's "never".
+        Using root As New DirectoryServices.DirectoryEntry("LDAP://127.0.0.1/DC=localhost"), search As New DirectoryServices.DirectorySearcher(root, "(sAMAccountName=alice)")
+            Assert.Equal(Date.MinValue, ActiveDirectoryHelper.GetDateFromADInterval(search.FindOne(), "accountExpires"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SearchFillsTheGridWithTheLatestLogonOfTheDCs()
         Ui.Run(Sub()
                    Using frm As MainForm = OpenWithSettings(Sample)
@@ -120,10 +128,9 @@ Public Class SearchTests
                    Using frm As MainForm = OpenWithSettings(Sample)
                        Dim titles As List(Of String) = Ui.WithModals(
                            Sub()
-                               ' The search thread marks itself running, then waits for this thread to
-                               ' pump messages to show its first progress.
+                               ' The searcher is marked running before its thread starts; the thread then
+                               ' waits for this thread to pump messages to show its first progress.
                                frm.SearchBtn.PerformClick()
-                               Threading.SpinWait.SpinUntil(Function() CBool(Ui.GetMember(Ui.GetMember(frm, "Searcher"), "IsSearching")))
                                Assert.False(frm.ExitToolStripMenuItem.Enabled)
                                frm.MainCancelBtn.PerformClick()
                                frm.Close()

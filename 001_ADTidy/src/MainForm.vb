@@ -558,7 +558,7 @@ Public Class MainForm
         End Try
 
         'Create the file and write the settings
-        Dim XmlWriter As Xml.XmlWriter
+        Dim XmlWriter As Xml.XmlWriter = Nothing
         Try
             XmlWriter = Xml.XmlWriter.Create(XmlLocation)
 
@@ -629,12 +629,13 @@ Public Class MainForm
         Catch ex As Exception
             MessageBox.Show("Error writing to XML file: " & ex.Message, "Error Saving Settings", MessageBoxButtons.OK, MessageBoxIcon.Error)
 
-            ' When writing fails, the partly written file is removed so a truncated settings file
-            ' is not left at the chosen path.
+            ' When writing fails, the writer is closed and the partly written file is removed so a
+            ' truncated settings file is not left at the chosen path.
             Try
+                If XmlWriter IsNot Nothing Then XmlWriter.Close()
                 If System.IO.File.Exists(XmlLocation) Then System.IO.File.Delete(XmlLocation)
             Catch ex2 As Exception
-                MessageBox.Show("Error deleting XML file: " & ex.Message, "Error Deleting XML File", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show("Error deleting XML file: " & ex2.Message, "Error Deleting XML File", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
 
         End Try

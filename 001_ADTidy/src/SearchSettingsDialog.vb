@@ -412,8 +412,8 @@ Public Class SearchSettingsDialog
         If OnlyFindChk.Checked = True Then
             ' IsNumeric accepts decimals, and CInt then rounds them. "0.4" becomes 0 and is
             ' rejected by the < 1 check, while "1.5" becomes 2 and is accepted. A value beyond
-            ' Integer range passes IsNumeric and makes CInt throw OverflowException.
-            If IsNumeric(DaysBox.Text) = False Then
+            ' Integer range is refused here, before CInt could overflow.
+            If IsNumeric(DaysBox.Text) = False OrElse Math.Abs(CDbl(DaysBox.Text)) > Integer.MaxValue Then
                 'Invalid number of days entered
                 MessageBox.Show("Please enter a valid number of days or uncheck the ""Only find accounts that have not logged on for"" option", "Invalid Number Of Days Specified", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Exit Sub

@@ -294,11 +294,13 @@ Public Class AccountRemoveAllGroupsAction
                                                 ' becomes Sales.
                                                 Dim currentGroupCanonicalName As String = Item.Substring(0, Item.IndexOf(",")).Remove(0, 3)
                                                 ' The account searcher is reused for the group
-                                                ' lookup, which overwrites its filter. The account
-                                                ' filter is rebuilt before the next account.
-                                                ' directorySearchResult is a separate object, so its
-                                                ' Path stays valid for the Remove below.
-                                                directorySearcher.Filter = ("(&(ObjectClass=Group)(CN=" & (currentGroupCanonicalName.Replace("\", "\5c").Replace("*", "\2a").Replace("(", "\28").Replace(")", "\29") & "))"))
+                                                ' lookup, which overwrites its filter. The group is
+                                                ' found by its full distinguished name, as memberOf
+                                                ' gives it, so a group of the same name elsewhere is
+                                                ' not taken. The account filter is rebuilt before the
+                                                ' next account. directorySearchResult is a separate
+                                                ' object, so its Path stays valid for the Remove below.
+                                                directorySearcher.Filter = ("(&(ObjectClass=Group)(distinguishedName=" & (Item.Replace("\", "\5c").Replace("*", "\2a").Replace("(", "\28").Replace(")", "\29") & "))"))
                                                 Dim groupSearchResult As SearchResult = directorySearcher.FindOne
 
                                                 If (groupSearchResult Is Nothing) Then

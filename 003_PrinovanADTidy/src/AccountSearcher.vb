@@ -228,14 +228,17 @@ Public Class AccountSearcher
     ''' </summary>
     Public Sub GetSearchResultsAsync()
 
-        ' IsSearching is only set once DoSearch is running on the new thread, and it is cleared in
-        ' DoSearch's Finally block.
+        ' IsSearching is set, and an earlier cancel cleared, before the new thread starts, so a
+        ' second call made at once is refused and a cancel made at once is not lost. IsSearching
+        ' is cleared in DoSearch's Finally block.
         If Me.IsSearching Then
 
             Throw New ApplicationException("Already performing a search, please wait until this search is complete")
 
         Else
 
+            Me._IsSearching = True
+            _Cancelled = False
             Dim searchThread As New Threading.Thread(AddressOf Me.DoSearch)
             searchThread.Start()
 
@@ -275,9 +278,6 @@ Public Class AccountSearcher
     ''' through the Finally block that clears IsSearching.
     ''' </summary>
     Private Sub DoSearch()
-
-        Me._IsSearching = True
-        _Cancelled = False
 
         Dim warnings As New StringBuilder
         ' Read by the outer Catch so the error message names the DC being queried. It keeps this

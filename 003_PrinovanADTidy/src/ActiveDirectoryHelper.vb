@@ -62,11 +62,13 @@ Public Class ActiveDirectoryHelper
         Dim DomainContext As DirectoryContext = GetDomainContext(DomainName, ConnectionUsername, ConnectionPassword)
 
         ' Each controller is disposed once its name has been copied, so the list holds only
-        ' strings.
-        For Each DomainController As DomainController In DirectoryServices.ActiveDirectory.Domain.GetDomain(DomainContext).DomainControllers
-            ControllerList.Add(DomainController.Name)
-            DomainController.Dispose()
-        Next
+        ' strings. The domain is disposed once they have all been read.
+        Using CurrentDomain As Domain = DirectoryServices.ActiveDirectory.Domain.GetDomain(DomainContext)
+            For Each DomainController As DomainController In CurrentDomain.DomainControllers
+                ControllerList.Add(DomainController.Name)
+                DomainController.Dispose()
+            Next
+        End Using
 
         ' Sorted with the default string comparer, so callers get a stable display order.
         ControllerList.Sort()
@@ -97,7 +99,9 @@ Public Class ActiveDirectoryHelper
         Dim DomainContext As DirectoryContext = GetDomainContext(DomainName, ConnectionUsername, ConnectionPassword)
         ' The domain controller locator picks the controller, so repeated calls may name
         ' different ones.
-        Return Domain.GetDomain(DomainContext).FindDomainController().Name
+        Using CurrentDomain As Domain = Domain.GetDomain(DomainContext), Controller As DomainController = CurrentDomain.FindDomainController()
+            Return Controller.Name
+        End Using
 
     End Function
 
@@ -226,9 +230,9 @@ Public Class ActiveDirectoryHelper
             ' Through a SearchResult, large-integer attributes arrive as Int64, not as
             ' IADsLargeInteger.
             Dim DateNumber As Long = CType(Account.Properties(AttributeName)(0), Long)
-            ' Zero means the date was never set, and so does a missing attribute; both give
-            ' DateTime.MinValue.
-            If DateNumber = 0 Then
+            ' Zero means the date was never set, the largest Int64 means never (as accountExpires
+            ' holds it), and so does a missing attribute; all give DateTime.MinValue.
+            If DateNumber = 0 OrElse DateNumber = Long.MaxValue Then
                 Return DateTime.MinValue
             Else
                 ' FromFileTime reads 100-nanosecond ticks counted from 1601 UTC.
