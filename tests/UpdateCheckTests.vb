@@ -1,11 +1,13 @@
 Imports System.IO
 Imports System.Net
+Imports System.Net.Security
+Imports System.Security.Cryptography.X509Certificates
 
 Public Class UpdateCheckTests
 
     Const NewVersion As String = "New Version Available: A new version of AD Tidy is available, would you like to be taken to the page where it can be downloaded now?"
     ' Yes to the prompt: Mono cannot open the download page, so the program's own message names it.
-    Const NoBrowser As String = "Error Launching Browser: Unable to launch default browser - please manually browse to http://www.toolmaker.example/Software/ADTidy/Download.html"
+    Const NoBrowser As String = "Error Launching Browser: Unable to launch default browser - please manually browse to https://www.toolmaker.example/Software/ADTidy/Download.html"
 
     ''' <summary>
     ''' The maker's web site is the stand-in in stubs/update-site, reached through http_proxy:
@@ -24,6 +26,11 @@ Public Class UpdateCheckTests
         Dim siteExe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "UpdateSite.exe")
         Dim site As Process = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" {1} ""{2}""", siteExe, port, www)) With {.UseShellExecute = False, .RedirectStandardOutput = True})
         site.StandardOutput.ReadLine() ' "Serving ...", once it listens
+        ' The stand-in's own certificate is trusted, as cert-sync --user would trust it; any other
+        ' fault in the certificate is still refused.
+        Dim siteCertificate As New X509Certificate2(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "site.crt"))
+        Dim oldValidation As RemoteCertificateValidationCallback = ServicePointManager.ServerCertificateValidationCallback
+        ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) errors = SslPolicyErrors.None OrElse (errors = SslPolicyErrors.RemoteCertificateChainErrors AndAlso certificate.GetRawCertData().SequenceEqual(siteCertificate.RawData))
 
         ' Mono reads http_proxy once per process, at its first web request; read it again here as a
         ' program started with it would.
@@ -52,6 +59,7 @@ Public Class UpdateCheckTests
         Finally
             If Not site.HasExited Then site.Kill()
             Environment.SetEnvironmentVariable("http_proxy", oldVariable)
+            ServicePointManager.ServerCertificateValidationCallback = oldValidation
             WebRequest.DefaultWebProxy = oldProxy
             Directory.Delete(www, True)
         End Try

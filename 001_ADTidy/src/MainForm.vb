@@ -440,9 +440,9 @@ Public Class MainForm
         Else
             If MessageBox.Show("A new version of AD Tidy is available, would you like to be taken to the page where it can be downloaded now?", "New Version Available", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
                 Try
-                    Process.Start("http://www.toolmaker.example/Software/ADTidy/Download.html")
+                    Process.Start("https://www.toolmaker.example/Software/ADTidy/Download.html")
                 Catch ex As Exception
-                    MessageBox.Show("Unable to launch default browser - please manually browse to http://www.toolmaker.example/Software/ADTidy/Download.html", "Error Launching Browser", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    MessageBox.Show("Unable to launch default browser - please manually browse to https://www.toolmaker.example/Software/ADTidy/Download.html", "Error Launching Browser", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End Try
             End If
         End If

@@ -434,7 +434,7 @@ Partial Public Class MainWindow
         Try
 
             'Read web location of "latest version" settings file
-            Dim UpdateManager As New Prinovan.Updater.UpdateManager("AD Tidy Free Edition", My.Application.Info.Version, "http://updates.example/Software/ADTidy/LatestVersion.xml", "http://updates.example/Software/ADTidy/ADTidyInstaller.zip")
+            Dim UpdateManager As New Prinovan.Updater.UpdateManager("AD Tidy Free Edition", My.Application.Info.Version, "https://updates.example/Software/ADTidy/LatestVersion.xml", "https://updates.example/Software/ADTidy/ADTidyInstaller.zip")
 
             If UpdateManager.IsUpdateAvailable(False) Then
 

@@ -207,7 +207,7 @@ Public Class Utility
             WriteDebugEntry("Checking for updates (Silent=" & Silent.ToString & ")...")
 
             Dim wc As New WebClient
-            Dim LatestVersionInformationFromFile As String = wc.DownloadString("http://www.toolmaker.example/Software/ADTidy/LatestVersion.txt")
+            Dim LatestVersionInformationFromFile As String = wc.DownloadString("https://www.toolmaker.example/Software/ADTidy/LatestVersion.txt")
             ' An empty download counts as a failure, so it follows the same Silent rule as a
             ' network error.
             If String.IsNullOrEmpty(LatestVersionInformationFromFile) = True Then
