@@ -167,9 +167,9 @@ Public Class ConfigureFilterDialog
     End Sub
 
     ''' <summary>
-    ''' A selected group receives the new item as its last child. A selected condition gets the item
-    ''' inserted straight after it, under the same parent. With no selection, the root is selected
-    ''' first.
+    ''' A selected group, or the root, receives the new item as its last child. A selected condition
+    ''' gets the item inserted straight after it, under the same parent. With no selection, the root
+    ''' is selected first.
     ''' </summary>
     Private Sub AddNewItemToTree(ByVal NewItem As FilterCondition)
         'The new item has been configured, make sure it is in the correct place in the tree
@@ -190,8 +190,9 @@ Public Class ConfigureFilterDialog
         End If
         NewItem.Parent = Parent
         ' This tests the selected item, not Parent, because Parent may have been replaced by the
-        ' selected item's own parent above.
-        If DirectCast(FilterTreeView.SelectedItem, FilterCondition).IsGroup Then
+        ' selected item's own parent above. The root is not flagged as a group but takes children
+        ' the same way.
+        If DirectCast(FilterTreeView.SelectedItem, FilterCondition).IsGroup OrElse DirectCast(FilterTreeView.SelectedItem, FilterCondition).IsRoot Then
             Parent.Children.Add(NewItem)
             Parent.IsExpanded = True
         Else
@@ -436,8 +437,8 @@ Public Class ConfigureFilterDialog
             MessageBox.Show("The root filter item cannot be moved", "Invalid Item Selected", MessageBoxButton.OK, MessageBoxImage.Exclamation)
             Exit Sub
         End If
-        ' Example: X is last in group G under the root. X is removed from G and added at the end
-        ' of the root's children.
+        ' Example: X is last in group G under the root. X is removed from G and inserted in the
+        ' root's children straight after G.
         If SelectedItem.Index = SelectedItem.Parent.Children.Count - 1 Then
             'The selected item is the last item in the group, check if the item is within a group
             If SelectedItem.Parent.IsRoot Then
@@ -447,7 +448,7 @@ Public Class ConfigureFilterDialog
             End If
             SelectedItem.Parent.Children.Remove(SelectedItem)
             FilterCondition.FixIndexes(SelectedItem.Parent, False)
-            SelectedItem.Parent.Parent.Children.Add(SelectedItem)
+            SelectedItem.Parent.Parent.Children.Insert(SelectedItem.Parent.Index + 1, SelectedItem)
             FilterCondition.FixIndexes(SelectedItem.Parent.Parent, False)
         Else
             SelectedItem.Parent.Children.Remove(SelectedItem)

@@ -1,8 +1,8 @@
 Imports System.Windows
 
 ''' <summary>
-''' Returns either NeverExpire = True with SpecifiedDate cleared, or a SpecifiedDate one day after
-''' the picked date. Cancel leaves both unchanged.
+''' Returns either NeverExpire = True with SpecifiedDate cleared, or NeverExpire = False with a
+''' SpecifiedDate one day after the picked date. Cancel leaves both unchanged.
 ''' </summary>
 Public Class EnterExpiryDateDialog
     Inherits EntryDialogBase
@@ -21,9 +21,10 @@ Public Class EnterExpiryDateDialog
             Me.NeverExpireChk.IsChecked = True
         Else
             ' Nothing for a DateTime is DateTime.MinValue, so an unset date leaves the picker
-            ' empty.
+            ' empty. A stored date is one day after the date picked, so the picker shows the day
+            ' before it.
             If Me.SpecifiedDate <> Nothing Then
-                Me.DateBox.SelectedDate = Me.SpecifiedDate
+                Me.DateBox.SelectedDate = Me.SpecifiedDate.AddDays(-1)
             End If
         End If
     End Sub
@@ -50,6 +51,7 @@ Public Class EnterExpiryDateDialog
                 ' Set specified date
                 '
                 Me.SpecifiedDate = DateBox.SelectedDate.Value.AddDays(1)
+                Me.NeverExpire = False
 
                 ' Picking 10 March stores 11 March 00:00.
                 Me.DialogResult = True

@@ -27,9 +27,8 @@ Public Class EnterTextParameterDialog
     End Sub
 
     Private Sub OKBtn_Click(sender As Object, e As RoutedEventArgs) Handles OKBtn.Click
-        ' Only the types listed below refuse an empty value. Other types, such as MoveAccounts and
-        ' ExportCsvFile, reach the assignment further down with an empty string. Text made only of
-        ' spaces is not empty, so it passes.
+        ' Only the types listed below refuse an empty value. Other types reach the assignment
+        ' further down with an empty string. Text made only of spaces is not empty, so it passes.
         If String.IsNullOrEmpty(Me.ValueBox.Text) Then
             '
             ' If the user hasn't entered a valid string, then
@@ -48,6 +47,12 @@ Public Class EnterTextParameterDialog
                 Exit Sub
             ElseIf EditingType = AccountAction.ActionType.ExternalScript Then
                 MessageBox.Show("Please specify a script file path", "No Script Specified", MessageBoxButton.OK, MessageBoxImage.Warning)
+                Exit Sub
+            ElseIf EditingType = AccountAction.ActionType.MoveAccounts Then
+                MessageBox.Show("Please select the container to move accounts to by using the Select Container button", "No Container Selected", MessageBoxButton.OK, MessageBoxImage.Warning)
+                Exit Sub
+            ElseIf EditingType = AccountAction.ActionType.ExportCsvFile Then
+                MessageBox.Show("Please specify the file to export to", "No File Specified", MessageBoxButton.OK, MessageBoxImage.Warning)
                 Exit Sub
             End If
         End If

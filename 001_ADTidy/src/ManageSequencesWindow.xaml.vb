@@ -48,8 +48,8 @@ Public Class ManageSequencesWindow
         Try
             Dim cw = CollectionViewSource.GetDefaultView(Core.ActionSequences)
             ' The default view belongs to the shared collection and survives between openings of
-            ' this window, so the sort is added only once. The filter is simply reassigned each
-            ' time.
+            ' this window, so the sort is added only once. The filter is assigned each time and
+            ' taken off again in Window_Closed.
             If cw.SortDescriptions.Count = 0 Then cw.SortDescriptions.Add(New SortDescription("Name", ListSortDirection.Ascending))
             cw.Filter = New Predicate(Of Object)(AddressOf SearchChanged)
             Me.SequencesListBox.ItemsSource = cw
@@ -57,6 +57,11 @@ Public Class ManageSequencesWindow
             MessageBox.Show("Error loading action sequence management window: " & ex.Message, "Error Loading Window", MessageBoxButton.OK, MessageBoxImage.Error)
             Me.Close()
         End Try
+    End Sub
+
+    Private Sub Window_Closed(sender As Object, e As EventArgs) Handles MyBase.Closed
+        ' The filter reads this window's search box, so it must not outlive the window.
+        CollectionViewSource.GetDefaultView(Core.ActionSequences).Filter = Nothing
     End Sub
 
     Private Sub ListBoxItem_DoubleClick(ByVal Sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)

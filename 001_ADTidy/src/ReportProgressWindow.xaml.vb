@@ -79,8 +79,9 @@ Partial Public Class ReportProgressWindow
 #Region " On Closing & Close Button "
 
     ''' <summary>
-    ''' While the report runs, closing is refused and turned into a cancel prompt. Only Finished
-    ''' sets _AllowClose, so the window cannot close until the report thread has returned.
+    ''' While the report runs, closing is refused and turned into a cancel prompt. Finished sets
+    ''' _AllowClose, so the window cannot close until the report thread has returned; Loaded sets it
+    ''' when no settings were given, as no report then starts.
     ''' </summary>
     Private Sub ReportProgressWindow_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         If _AllowClose Then
@@ -91,8 +92,9 @@ Partial Public Class ReportProgressWindow
                 Log.WriteDebugEntry("Error saving auto close progress window preference: " & ex.Message)
             End Try
 
-            ' A cancelled report returns False, so the caller should not read Results as complete.
-            If _Reporter.Cancelled Then
+            ' A cancelled report, or none, returns False, so the caller should not read Results as
+            ' complete.
+            If _Reporter.Cancelled OrElse Settings Is Nothing Then
                 Me.DialogResult = False
             Else
                 Me.DialogResult = True
@@ -115,6 +117,7 @@ Partial Public Class ReportProgressWindow
         ' Without settings the report is never started.
         If Settings Is Nothing Then
             MessageBox.Show("Internal error: No report settings specified", "Internal Error", MessageBoxButton.OK, MessageBoxImage.Warning)
+            _AllowClose = True
             Me.DialogResult = False
             Return
         End If

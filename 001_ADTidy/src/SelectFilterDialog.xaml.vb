@@ -217,7 +217,8 @@ Public Class SelectFilterDialog
                 Return
             Else
                 File.Delete(filterToDelete.FileLocation)
-                Me.InUseFilterDeleted = True
+                ' showDeleteConfirmation is False only when the caller's current filter was deleted.
+                If Not showDeleteConfirmation Then Me.InUseFilterDeleted = True
             End If
 
             ' The file is already deleted at this point, so list errors are only logged and not
