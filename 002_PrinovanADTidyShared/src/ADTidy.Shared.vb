@@ -70,8 +70,9 @@ Public Class ActionReversalSet
     End Property
 
     Public Sub SaveToFile(FilePath As String)
-        ' Missing folders are created first so that the FileStream can be opened.
-        If Not Directory.Exists(Path.GetDirectoryName(FilePath)) Then Directory.CreateDirectory(Path.GetDirectoryName(FilePath))
+        ' Missing folders are created first so that the FileStream can be opened. A plain file
+        ' name has no folder part and goes to the current folder.
+        If Path.GetDirectoryName(FilePath) <> String.Empty AndAlso Not Directory.Exists(Path.GetDirectoryName(FilePath)) Then Directory.CreateDirectory(Path.GetDirectoryName(FilePath))
         ' FileMode.Create truncates an existing file of the same name.
         Using MemStream As New FileStream(FilePath, FileMode.Create)
             Dim serialiser As New XmlSerializer(GetType(ActionReversalSet))
@@ -81,7 +82,7 @@ Public Class ActionReversalSet
 
     Public Shared Function LoadFromFile(FilePath As String) As ActionReversalSet
         ' FileMode.Open throws if the file does not exist.
-        Using MemStream As New FileStream(FilePath, FileMode.Open)
+        Using MemStream As New FileStream(FilePath, FileMode.Open, FileAccess.Read)
             Dim serialiser As New XmlSerializer(GetType(ActionReversalSet))
             Return serialiser.Deserialize(MemStream)
         End Using
@@ -357,7 +358,7 @@ Public Class ActionSequence
     Public Property FilePath As String
 
     Public Sub SaveToFile(FilePath As String)
-        If Not Directory.Exists(Path.GetDirectoryName(FilePath)) Then Directory.CreateDirectory(Path.GetDirectoryName(FilePath))
+        If Path.GetDirectoryName(FilePath) <> String.Empty AndAlso Not Directory.Exists(Path.GetDirectoryName(FilePath)) Then Directory.CreateDirectory(Path.GetDirectoryName(FilePath))
         Using MemStream As New FileStream(FilePath, FileMode.Create)
             Dim serialiser As New XmlSerializer(GetType(ActionSequence))
             serialiser.Serialize(MemStream, Me)
@@ -365,7 +366,7 @@ Public Class ActionSequence
     End Sub
 
     Public Shared Function LoadFromFile(FilePath As String) As ActionSequence
-        Using MemStream As New FileStream(FilePath, FileMode.Open)
+        Using MemStream As New FileStream(FilePath, FileMode.Open, FileAccess.Read)
             Dim serialiser As New XmlSerializer(GetType(ActionSequence))
             Return serialiser.Deserialize(MemStream)
         End Using
@@ -475,6 +476,7 @@ Public Class ActionSequence
                                             ' is skipped for this action. An action is never
                                             ' applied unless its original value could be
                                             ' captured.
+                                            If Not String.IsNullOrEmpty(ErrorInformation) Then ErrorInformation &= " | "
                                             ErrorInformation &= "Could not get original value for reversal of action " & Actions(i).DisplayText & " : " & ex.Message
                                             If Not ContinueOnError Then
                                                 Exit For
@@ -531,6 +533,7 @@ Public Class ActionSequence
                                     Catch ex As Exception
                                         'Flag the error with a message, but allow the action
                                         'to go through with a success result
+                                        If Not String.IsNullOrEmpty(ErrorInformation) Then ErrorInformation &= " | "
                                         ErrorInformation &= "Action was performed successfully but reversal profile could not be generated: " & ex.Message
                                         ' Recording this in ErrorInformation means the target
                                         ' is reported with errors and not counted as a

@@ -404,6 +404,8 @@ Public Class AccountAction
                 If ScriptProcess.HasExited = False Then
                     Log.WriteDebugEntry("Script has taken longer than 15 seconds to complete. The script has not been terminated and may continue running in the background until it completes")
                 End If
+                ' Disposing releases only this handle; a script still running goes on.
+                ScriptProcess.Dispose()
 
             Case ActionType.Move
                 Dim NewParentFolderPath As String = GetStringParameter()
@@ -436,6 +438,7 @@ Public Class AccountAction
                                 GroupDirectoryEntry.Invoke("Remove", New Object() {"LDAP://" & ResultItem.DistinguishedName})
                             Catch ex As Exception
                                 If ex.InnerException IsNot Nothing Then Throw ex.InnerException
+                                Throw
                             End Try
                         End Using
                     Catch ex As Exception
@@ -464,6 +467,7 @@ Public Class AccountAction
                             GroupDirectoryEntry.Invoke("Remove", New Object() {"LDAP://" & ResultItem.DistinguishedName})
                         Catch ex As Exception
                             If ex.InnerException IsNot Nothing Then Throw ex.InnerException
+                            Throw
                         End Try
                     End Using
                 Catch ex As Exception
@@ -668,8 +672,8 @@ Public Class AccountAction
                 End If
 
             Case ActionType.Move
-                'Store the original parent folder
-                Return CType(Parameter, String)
+                'Store the original parent folder, taken from the account's DN; Parameter is the destination
+                Return Paths.GetParentContainerFromPathAsDistinguishedName(CStr(AccountDirectoryEntry.Properties("distinguishedName").Value))
 
             Case ActionType.RemoveFromAllGroups
                 'This requires storage of all groups the user was a member of - store the distinguished names

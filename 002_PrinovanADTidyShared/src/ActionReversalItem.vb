@@ -267,6 +267,8 @@ Public Class ActionReversalItem
                                 ' Invoke wraps directory errors in an outer exception. The inner
                                 ' one carries the real message.
                                 Throw ex.InnerException
+                            Else
+                                Throw
                             End If
                         End Try
                     End Using
@@ -361,7 +363,7 @@ Public Class ActionReversalItem
                 Dim OriginalAdPath As String = GetStringParameter()
                 ' OriginalValue holds the DN of the container the account came from, not the
                 ' account's own DN. The account is moved back under it.
-                Using NewParentEntry As New System.DirectoryServices.DirectoryEntry("LDAP://" & DomainController & ":389/" & OriginalAdPath)
+                Using NewParentEntry As New System.DirectoryServices.DirectoryEntry("LDAP://" & DomainController & ":389/" & OriginalAdPath.Replace("/", "\/"))
                     If String.IsNullOrEmpty(Username) = False Then
                         NewParentEntry.Username = Username
                         NewParentEntry.Password = Password
@@ -389,6 +391,8 @@ Public Class ActionReversalItem
                             Catch ex As Exception
                                 If ex.InnerException Is Nothing = False Then
                                     Throw ex.InnerException
+                                Else
+                                    Throw
                                 End If
                             End Try
 

@@ -57,7 +57,7 @@ Public Class AutomatedRule
     ''' FileMode.Create overwrites an existing file. A missing parent directory is created first.
     ''' </summary>
     Sub SaveToFile(ByVal FilePath As String)
-        If Not Directory.Exists(Path.GetDirectoryName(FilePath)) Then Directory.CreateDirectory(Path.GetDirectoryName(FilePath))
+        If Path.GetDirectoryName(FilePath) <> String.Empty AndAlso Not Directory.Exists(Path.GetDirectoryName(FilePath)) Then Directory.CreateDirectory(Path.GetDirectoryName(FilePath))
         Using s As New FileStream(FilePath, FileMode.Create)
             Dim x As New XmlSerializer(GetType(AutomatedRule))
             x.Serialize(s, Me)
@@ -65,7 +65,7 @@ Public Class AutomatedRule
     End Sub
     Shared Function LoadFromFile(ByVal FilePath As String) As AutomatedRule
         ' FileMode.Open throws if the file does not exist.
-        Using s As New FileStream(FilePath, FileMode.Open)
+        Using s As New FileStream(FilePath, FileMode.Open, FileAccess.Read)
             Dim x As New XmlSerializer(GetType(AutomatedRule))
             Dim RuleLoaded As AutomatedRule
             RuleLoaded = x.Deserialize(s)

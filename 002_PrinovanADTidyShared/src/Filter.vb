@@ -79,14 +79,14 @@ Public Class Filter
     ''' FileLocation and Unsaved are XmlIgnore and are not written.
     ''' </summary>
     Sub SaveToFile(ByVal FilePath As String)
-        If Not Directory.Exists(Path.GetDirectoryName(FilePath)) Then Directory.CreateDirectory(Path.GetDirectoryName(FilePath))
+        If Path.GetDirectoryName(FilePath) <> String.Empty AndAlso Not Directory.Exists(Path.GetDirectoryName(FilePath)) Then Directory.CreateDirectory(Path.GetDirectoryName(FilePath))
         Using s As New FileStream(FilePath, FileMode.Create)
             Dim x As New XmlSerializer(GetType(Filter))
             x.Serialize(s, Me)
         End Using
     End Sub
     Shared Function LoadFromFile(ByVal FilePath As String) As Filter
-        Using s As New FileStream(FilePath, FileMode.Open)
+        Using s As New FileStream(FilePath, FileMode.Open, FileAccess.Read)
             Dim x As New XmlSerializer(GetType(Filter))
             Dim FilterLoaded As Filter
             ' FileLocation is not set here. Parent links are not stored, so they stay Nothing

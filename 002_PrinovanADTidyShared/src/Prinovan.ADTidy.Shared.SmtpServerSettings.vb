@@ -35,7 +35,7 @@ Public Class SmtpServerSettings
   Public Sub SaveToFile(ByVal FilePath As String)
     'Save settings object to XML file (overwrites existing file if it exists)
 
-    If Not Directory.Exists(Path.GetDirectoryName(FilePath)) Then Directory.CreateDirectory(Path.GetDirectoryName(FilePath))
+    If Path.GetDirectoryName(FilePath) <> String.Empty AndAlso Not Directory.Exists(Path.GetDirectoryName(FilePath)) Then Directory.CreateDirectory(Path.GetDirectoryName(FilePath))
     ' FileMode.Create truncates an existing file, so earlier settings are replaced rather than
     ' merged.
     Using fs As New FileStream(FilePath, FileMode.Create)
@@ -52,7 +52,7 @@ Public Class SmtpServerSettings
   ''' <param name="FilePath">The file to load from</param>
   Public Shared Function LoadFromFile(ByVal FilePath As String) As SmtpServerSettings
     'Load these settings from a file
-    Using fs As New FileStream(FilePath, FileMode.Open)
+    Using fs As New FileStream(FilePath, FileMode.Open, FileAccess.Read)
       Dim x As New XmlSerializer(GetType(SmtpServerSettings))
       Dim Settings As SmtpServerSettings = CType(x.Deserialize(fs), SmtpServerSettings)
       If Settings IsNot Nothing Then Settings.FilePath = FilePath

@@ -72,7 +72,7 @@ Public Class ReportSettings
         End If
 
         ' FileStream won't create folders, so a missing directory is created first.
-        If Directory.Exists(Path.GetDirectoryName(FilePath)) = False Then Directory.CreateDirectory(Path.GetDirectoryName(FilePath))
+        If Path.GetDirectoryName(FilePath) <> String.Empty AndAlso Directory.Exists(Path.GetDirectoryName(FilePath)) = False Then Directory.CreateDirectory(Path.GetDirectoryName(FilePath))
         ' FileMode.Create replaces any existing file.
         Using strmWtr As New FileStream(FilePath, FileMode.Create)
             Dim serialiser As New XmlSerializer(GetType(ReportSettings))
@@ -85,7 +85,7 @@ Public Class ReportSettings
     ''' their defaults for these.
     ''' </summary>
     Public Shared Function LoadFromFile(ByVal FilePath As String) As ReportSettings
-        Using strmRdr As New FileStream(FilePath, FileMode.Open)
+        Using strmRdr As New FileStream(FilePath, FileMode.Open, FileAccess.Read)
             Dim serialiser As New XmlSerializer(GetType(ReportSettings))
             Dim objReportSettings As ReportSettings = DirectCast(serialiser.Deserialize(strmRdr), ReportSettings)
             Return objReportSettings

@@ -210,8 +210,10 @@ Public Class Reporter
 
             Try
                 ' rootOfDomain is passed down as the Domain argument for attribute lookups. It is
-                ' disposed in the Finally block below.
-                rootOfDomain = System.DirectoryServices.ActiveDirectory.Domain.GetDomain(Prinovan.ActiveDirectory.DomainInfo.GetDomainContext(Settings.DomainName, Settings.Username, Settings.Password)).GetDirectoryEntry
+                ' disposed in the Finally block below; the domain object is disposed at once.
+                Using CurrentDomain As System.DirectoryServices.ActiveDirectory.Domain = System.DirectoryServices.ActiveDirectory.Domain.GetDomain(Prinovan.ActiveDirectory.DomainInfo.GetDomainContext(Settings.DomainName, Settings.Username, Settings.Password))
+                    rootOfDomain = CurrentDomain.GetDirectoryEntry
+                End Using
             Catch ex As Exception
                 RaiseEvent ProgressChangedDetail(New ProgressUpdateItem(ProgressUpdateItem.ProgressType.FatalError, "Could not bind to root of domain: " & ex.Message))
                 Return Nothing
@@ -1036,7 +1038,7 @@ Public Class Reporter
                 For Each listValue As Object In CType(valueOfEntry, IEnumerable)
                     Dim singleResult As Boolean = False
 
-                    singleResult = Me.SingleValueMatchesFilter(Condition, AdObject, ResultItem, CurrentResults, Domain, DomainController, GlobalCatalogWithPort, valueOfEntry)
+                    singleResult = Me.SingleValueMatchesFilter(Condition, AdObject, ResultItem, CurrentResults, Domain, DomainController, GlobalCatalogWithPort, listValue)
 
                     'As soon as one item is matched, return true that the filter matches
                     If singleResult = True Then Return True
@@ -1053,9 +1055,9 @@ Public Class Reporter
 
     ''' <summary>
     ''' Null values are settled first: negative operators match, and other operators continue only
-    ''' for DateTime and Boolean attributes. Any operator and value-type pair not handled below,
-    ''' including Equals on an unlisted value type, ends in the ApplicationException at the bottom,
-    ''' which MatchesFilter turns into "no match".
+    ''' for DateTime and Boolean attributes; for any other type Does_Not_Equals matches as well. Any
+    ''' operator and value-type pair not handled below, including Equals on an unlisted value type,
+    ''' ends in the ApplicationException at the bottom, which MatchesFilter turns into "no match".
     ''' </summary>
     Private Function SingleValueMatchesFilter(ByVal Condition As FilterCondition, ByVal AdObject As System.DirectoryServices.SearchResult, ByVal ResultItem As ReportResultItem, ByVal CurrentResults As Dictionary(Of String, ReportResultItem), ByVal Domain As System.DirectoryServices.DirectoryEntry, ByVal DomainController As String, ByVal GlobalCatalogWithPort As String, ByVal AttributeValue As Object) As Boolean
 
@@ -1064,9 +1066,9 @@ Public Class Reporter
             If Condition.PropertyOperator.Type = AdAttributeOperator.PropertyOperatorType.Does_not_start_with OrElse Condition.PropertyOperator.Type = AdAttributeOperator.PropertyOperatorType.Does_not_contains OrElse Condition.PropertyOperator.Type = AdAttributeOperator.PropertyOperatorType.Does_not_end_with OrElse Condition.PropertyOperator.Type = AdAttributeOperator.PropertyOperatorType.Dates_less_than_x_days_ago OrElse Condition.PropertyOperator.Type = AdAttributeOperator.PropertyOperatorType.Values_no_items_match OrElse Condition.PropertyOperator.Type = AdAttributeOperator.PropertyOperatorType.Dates_after_than_x_days_ago Then
                 Return True
             Else
-                'Only date and boolean attributes can be compared any further when the attribute has no value - anything else is not matched
+                'Only date and boolean attributes can be compared any further when the attribute has no value - anything else is not matched, unless it is a does not equal condition
                 If Condition.TargetProperty.LdapAttribute.ValueType <> AdAttribute.AttributeValueType.DateTime AndAlso Condition.TargetProperty.LdapAttribute.ValueType <> AdAttribute.AttributeValueType.Boolean Then
-                    Return False
+                    Return Condition.PropertyOperator.Type = AdAttributeOperator.PropertyOperatorType.Does_Not_Equals
                 End If
             End If
         End If

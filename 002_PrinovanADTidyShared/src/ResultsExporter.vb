@@ -63,8 +63,9 @@ Public Class ResultsExporter
                                 End If
                             End If
                             ' Empty or whitespace values are written as a single space, so
-                            ' every field is a quoted value.
+                            ' every field is a quoted value. A quote inside a value is doubled.
                             If String.IsNullOrWhiteSpace(value) Then value = " "
+                            value = value.Replace("""", """""")
                             If a = IncludedAttributes.Count - 1 Then
                                 output.Write("""" & value & """")
                             Else
