@@ -410,7 +410,7 @@ Public Class AccountAction
             Case ActionType.Move
                 Dim NewParentFolderPath As String = GetStringParameter()
                 'Create the directory entry for the new parent folder
-                Using NewParent As New DirectoryEntry("LDAP://" & DomainController & ":389/" & NewParentFolderPath)
+                Using NewParent As New DirectoryEntry("LDAP://" & DomainController & ":389/" & NewParentFolderPath.Replace("/", "\/"))
                     If Not String.IsNullOrEmpty(Username) Then
                         NewParent.Username = Username
                         NewParent.Password = Password
