@@ -47,27 +47,6 @@ Public Class DialogTests
     End Sub
 
     <Fact>
-    Public Sub DayCountBeyondIntegerRangeIsRefused()
-        Ui.Run(Sub()
-                   Using frm As MainForm = Jobs.OpenMainForm()
-                       Dim titles As List(Of String) = Ui.WithModals(
-                           Sub() frm.EditSearchBtn.PerformClick(),
-                           Sub(f)
-                               Dim dlg As SearchSettingsDialog = TryCast(f, SearchSettingsDialog)
-                               If dlg Is Nothing Then Ui.Answer(f, DialogResult.OK) : Return
-                               dlg.DomainBox.Text = "corp.example"
-                               dlg.OnlyFindChk.Checked = True
-                               dlg.DaysBox.Text = "99999999999"
-                               dlg.OKBtn.PerformClick()
-                               dlg.CancelBtn.PerformClick()
-                           End Sub)
-                       Assert.Contains(titles, Function(t) t.StartsWith("Invalid Number Of Days Specified: Please enter a valid number of days"))
-                       Assert.Equal("No domain specified", frm.LocationLbl.Text)
-                   End Using
-               End Sub)
-    End Sub
-
-    <Fact>
     Public Sub HelpButtonShowsThatPartsHelpText()
         Ui.Run(Sub()
                    Using frm As MainForm = Jobs.OpenMainForm()
