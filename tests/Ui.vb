@@ -14,7 +14,20 @@ Friend Module Ui
     Private ReadOnly Work As New BlockingCollection(Of Action)
     Private ReadOnly Worker As Thread = StartWorker()
 
+    Private Declare Function XOpenDisplay Lib "libX11" (ByVal name As IntPtr) As IntPtr
+    Private Declare Function XCloseDisplay Lib "libX11" (ByVal display As IntPtr) As Integer
+
     Private Function StartWorker() As Thread
+        ' Mono opens the X display once for the process, and if that one try fails every form after
+        ' it fails too; a display that now and then refused the first connection failed whole runs.
+        Dim display As IntPtr = IntPtr.Zero
+        For i As Integer = 1 To 50
+            display = XOpenDisplay(IntPtr.Zero)
+            If display <> IntPtr.Zero Then Exit For
+            Thread.Sleep(200)
+        Next
+        If display = IntPtr.Zero Then Throw New InvalidOperationException("X display " & Environment.GetEnvironmentVariable("DISPLAY") & " refuses connections; XAUTHORITY=" & Environment.GetEnvironmentVariable("XAUTHORITY") & "; /tmp/.X11-unix holds " & String.Join(" ", IO.Directory.GetFileSystemEntries("/tmp/.X11-unix")))
+        XCloseDisplay(display)
         Dim t As New Thread(Sub()
                                 For Each job As Action In Work.GetConsumingEnumerable()
                                     job()
