@@ -1,6 +1,6 @@
 Imports Prinovan.ActiveDirectory
 
-''' <summary>The container browser (issue 4): SelectAdContainerDialog and its AdTreeViewForm, against the stand-in.</summary>
+''' <summary>The container browser: SelectAdContainerDialog and its AdTreeViewForm, against the stand-in.</summary>
 <Collection("Stand-in DCs")>
 Public Class ContainerBrowserTests
 
