@@ -36,9 +36,7 @@ Public Class SettingsEditor
     Set(ByVal Value As Boolean)
       ' Written as a DWORD rather than text so the registry holds an integer; the getter reads
       ' back either form.
-      Dim num As Integer = 0
-      If Value Then num = 1
-      SaveSingleValue(NameOf(CheckForUpdates), num)
+      SaveSingleValue(NameOf(CheckForUpdates), If(Value, 1, 0))
     End Set
   End Property
 
@@ -49,9 +47,7 @@ Public Class SettingsEditor
       Return CBool(val)
     End Get
     Set(ByVal Value As Boolean)
-      Dim num As Integer = 0
-      If Value Then num = 1
-      SaveSingleValue(NameOf(DoNotShowReversalConfirmation), num)
+      SaveSingleValue(NameOf(DoNotShowReversalConfirmation), If(Value, 1, 0))
     End Set
   End Property
 
@@ -65,9 +61,7 @@ Public Class SettingsEditor
       Return CBool(val)
     End Get
     Set(ByVal Value As Boolean)
-      Dim num As Integer = 0
-      If Value Then num = 1
-      SaveSingleValue(NameOf(ShortenDistinguishedNames), num)
+      SaveSingleValue(NameOf(ShortenDistinguishedNames), If(Value, 1, 0))
     End Set
   End Property
 
@@ -78,9 +72,7 @@ Public Class SettingsEditor
       Return CBool(val)
     End Get
     Set(ByVal Value As Boolean)
-      Dim num As Integer = 0
-      If Value Then num = 1
-      SaveSingleValue(NameOf(ColumnWarningShown), num)
+      SaveSingleValue(NameOf(ColumnWarningShown), If(Value, 1, 0))
     End Set
   End Property
 
@@ -94,9 +86,7 @@ Public Class SettingsEditor
       Return CBool(val)
     End Get
     Set(ByVal Value As Boolean)
-      Dim num As Integer = 0
-      If Value Then num = 1
-      SaveSingleValue(NameOf(SafeSearch), num)
+      SaveSingleValue(NameOf(SafeSearch), If(Value, 1, 0))
     End Set
   End Property
 
@@ -107,9 +97,7 @@ Public Class SettingsEditor
       Return CBool(val)
     End Get
     Set(ByVal Value As Boolean)
-      Dim num As Integer = 0
-      If Value Then num = 1
-      SaveSingleValue(NameOf(ActionReversalPromptShown), num)
+      SaveSingleValue(NameOf(ActionReversalPromptShown), If(Value, 1, 0))
     End Set
   End Property
 
@@ -120,9 +108,7 @@ Public Class SettingsEditor
       Return CBool(val)
     End Get
     Set(ByVal Value As Boolean)
-      Dim num As Integer = 0
-      If Value Then num = 1
-      SaveSingleValue(NameOf(SaveCpu), num)
+      SaveSingleValue(NameOf(SaveCpu), If(Value, 1, 0))
     End Set
   End Property
 
@@ -133,9 +119,7 @@ Public Class SettingsEditor
       Return CBool(val)
     End Get
     Set(ByVal Value As Boolean)
-      Dim num As Integer = 0
-      If Value Then num = 1
-      SaveSingleValue(NameOf(AutoCloseProgressWindow), num)
+      SaveSingleValue(NameOf(AutoCloseProgressWindow), If(Value, 1, 0))
     End Set
   End Property
 
@@ -146,9 +130,7 @@ Public Class SettingsEditor
       Return CBool(val)
     End Get
     Set(ByVal Value As Boolean)
-      Dim num As Integer = 0
-      If Value Then num = 1
-      SaveSingleValue(NameOf(ReversalFilesEnabled), num)
+      SaveSingleValue(NameOf(ReversalFilesEnabled), If(Value, 1, 0))
     End Set
   End Property
 
@@ -159,9 +141,7 @@ Public Class SettingsEditor
       Return CBool(val)
     End Get
     Set(ByVal Value As Boolean)
-      Dim num As Integer = 0
-      If Value Then num = 1
-      SaveSingleValue(NameOf(DebugEnabled), num)
+      SaveSingleValue(NameOf(DebugEnabled), If(Value, 1, 0))
     End Set
   End Property
 
