@@ -156,7 +156,7 @@ Public Class SettingsEditor
       Dim val As String = ReadSingleValue(NameOf(ServerPort), REG_SETTINGS_PATH)
       If String.IsNullOrWhiteSpace(val) Then
         'If it hasn't been set return default
-        Return 8676
+        Return ADTidyServerClient.DEFAULT_TCP_PORT
       Else
         Return CInt(val)
       End If
