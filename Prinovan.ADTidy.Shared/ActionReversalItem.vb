@@ -453,9 +453,9 @@ Public Class ActionReversalItem
                     ' BitConverter uses the machine's byte order, and on a little-endian machine
                     ' bytes 0 to 3 hold the low half. For example, &H100000002 gives LowPart 2 and
                     ' HighPart 1.
-                    Dim IlIbtes() As Byte = BitConverter.GetBytes(CLng(OriginalValue))
-                    ExistingAccountExpiresValue.LowPart = BitConverter.ToInt32(IlIbtes, 0)
-                    ExistingAccountExpiresValue.HighPart = BitConverter.ToInt32(IlIbtes, 4)
+                    Dim ExpiryBytes() As Byte = BitConverter.GetBytes(CLng(OriginalValue))
+                    ExistingAccountExpiresValue.LowPart = BitConverter.ToInt32(ExpiryBytes, 0)
+                    ExistingAccountExpiresValue.HighPart = BitConverter.ToInt32(ExpiryBytes, 4)
                     AccountDirectoryEntry.Properties("accountExpires").Value = ExistingAccountExpiresValue
                     AccountDirectoryEntry.CommitChanges()
                 End If
