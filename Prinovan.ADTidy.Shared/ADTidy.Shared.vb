@@ -133,14 +133,14 @@ Public Class ActionReversalSet
                     ReversalItem.CurrentStatus = ActionReversalItem.ReversalStatus.LocatingAccount
                     ReversalItem.StatusDetails = "Searching for account..."
 
-                    ' RetriedSearch starts True, which means a SID search is still needed. It
+                    ' SidSearchNeeded starts True, which means a SID search is still needed. It
                     ' is cleared only when the stored path is accepted.
-                    Dim RetriedSearch As Boolean = True
+                    Dim SidSearchNeeded As Boolean = True
                     Dim DistinguishedName As String = String.Empty
 
                     Try
 
-                        ' With no path but a SID, nothing is bound here. RetriedSearch stays
+                        ' With no path but a SID, nothing is bound here. SidSearchNeeded stays
                         ' True and the account is looked up by SID only.
                         If String.IsNullOrEmpty(ReversalItem.AccountPath) Then
 
@@ -159,22 +159,21 @@ Public Class ActionReversalSet
                             ' uses "/" to split the server from the DN. For example
                             ' "CN=Sales/EU,OU=Groups" is sent as "CN=Sales\/EU,OU=Groups". The
                             ' port is fixed at 389.
-                            Using RootDse As New DirectoryEntry("LDAP://" & DomainController & ":389/" & ReversalItem.AccountPath.Replace("/", "\/"))
+                            Using AccountEntry As New DirectoryEntry("LDAP://" & DomainController & ":389/" & ReversalItem.AccountPath.Replace("/", "\/"))
                                 If Not String.IsNullOrEmpty(Username) Then
-                                    RootDse.Username = Username
-                                    RootDse.Password = Password
+                                    AccountEntry.Username = Username
+                                    AccountEntry.Password = Password
                                 End If
-                                RootDse.AuthenticationType = AuthenticationTypes.Secure
+                                AccountEntry.AuthenticationType = AuthenticationTypes.Secure
                                 Try
                                     ' With no stored SID there is nothing to compare against.
                                     ' The stored path is accepted as is, and whether the
                                     ' account still exists is only found out when the reversal
                                     ' binds to it.
                                     If String.IsNullOrEmpty(ReversalItem.AccountSid) Then
-                                        Dim BoundPath As String = RootDse.Path
                                         DistinguishedName = ReversalItem.AccountPath
                                         'Stop retry mechanism
-                                        RetriedSearch = False
+                                        SidSearchNeeded = False
                                         Exit Try
                                     End If
 
@@ -184,19 +183,19 @@ Public Class ActionReversalSet
                                     'recorded in the reversal item object, we'll stop and look for the account using
                                     'it's SID to make sure we reverse the actions against the original account, not a
                                     'newly created one with the same name
-                                    If RootDse.Properties.Contains("objectSid") Then
-                                        Dim AccountSid As New System.Security.Principal.SecurityIdentifier(DirectCast(RootDse.Properties("objectSid").Value, Byte()), 0)
+                                    If AccountEntry.Properties.Contains("objectSid") Then
+                                        Dim AccountSid As New System.Security.Principal.SecurityIdentifier(DirectCast(AccountEntry.Properties("objectSid").Value, Byte()), 0)
                                         ' Both sides are SecurityIdentifier.Value strings; the
                                         ' stored one is written the same way when the reversal
                                         ' item is generated. A missing objectSid or a
-                                        ' different SID leaves RetriedSearch True.
+                                        ' different SID leaves SidSearchNeeded True.
                                         If AccountSid.Value = ReversalItem.AccountSid Then
                                             DistinguishedName = ReversalItem.AccountPath
-                                            RetriedSearch = False
+                                            SidSearchNeeded = False
                                         End If
                                     End If
 
-                                    If RetriedSearch Then
+                                    If SidSearchNeeded Then
                                         Log.WriteDebugEntry("An account was found at the path specified in the reversal data but the SID does not match the SID stored in the reversal data")
                                     End If
 
@@ -207,7 +206,7 @@ Public Class ActionReversalSet
 
                         End If
 
-                        If RetriedSearch Then
+                        If SidSearchNeeded Then
 
                             If String.IsNullOrEmpty(ReversalItem.AccountSid) Then
                                 Throw New ApplicationException("Account could not be found by distinguished name and no SID is present in the reversal data")
@@ -220,15 +219,15 @@ Public Class ActionReversalSet
                                 ' "corp.example.com." becomes "DC=corp,DC=example,DC=com". The
                                 ' trailing dot is trimmed first so no empty DC component is
                                 ' produced.
-                                Using RootDse As New DirectoryEntry("LDAP://" & DomainController & ":389/DC=" & Domain.TrimEnd("."c).Replace(".", ",DC="))
+                                Using DomainRoot As New DirectoryEntry("LDAP://" & DomainController & ":389/DC=" & Domain.TrimEnd("."c).Replace(".", ",DC="))
                                     If Not String.IsNullOrEmpty(Username) Then
-                                        RootDse.Username = Username
-                                        RootDse.Password = Password
+                                        DomainRoot.Username = Username
+                                        DomainRoot.Password = Password
                                     End If
-                                    RootDse.AuthenticationType = AuthenticationTypes.Secure
+                                    DomainRoot.AuthenticationType = AuthenticationTypes.Secure
 
                                     'Locate the user based on it's SID
-                                    Using Searcher As New DirectorySearcher(RootDse)
+                                    Using Searcher As New DirectorySearcher(DomainRoot)
                                         Searcher.CacheResults = False
                                         Searcher.PropertiesToLoad.Add("distinguishedName")
 
