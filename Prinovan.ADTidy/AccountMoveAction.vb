@@ -38,7 +38,7 @@ Public Class AccountMoveAction
                                     directorySearcher.Filter = "sAMAccountName=" & userAccount.Replace("\", "\5c").Replace("*", "\2a").Replace("(", "\28").Replace(")", "\29")
                                     Dim directorySearchResult As SearchResult = directorySearcher.FindOne
 
-                                    If (Not (directorySearchResult) Is Nothing) Then
+                                    If directorySearchResult IsNot Nothing Then
 
                                         Using userAccountTarget As DirectoryEntry = directorySearchResult.GetDirectoryEntry
                                             userAccountTarget.MoveTo(Me.ParameterDirectoryEntry)

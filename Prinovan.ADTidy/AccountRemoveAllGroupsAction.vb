@@ -40,7 +40,7 @@ Public Class AccountRemoveAllGroupsAction
                                 directorySearcher.Filter = "sAMAccountName=" & userAccount.Replace("\", "\5c").Replace("*", "\2a").Replace("(", "\28").Replace(")", "\29")
                                 Dim directorySearchResult As SearchResult = directorySearcher.FindOne
 
-                                If (Not (directorySearchResult) Is Nothing) Then
+                                If directorySearchResult IsNot Nothing Then
 
                                     ' memberOf does not list the account's primary group, so
                                     ' that membership is never touched here. If the attribute
@@ -93,7 +93,7 @@ Public Class AccountRemoveAllGroupsAction
                                                 directorySearcher.Filter = ("(&(ObjectClass=Group)(distinguishedName=" & (Item.Replace("\", "\5c").Replace("*", "\2a").Replace("(", "\28").Replace(")", "\29") & "))"))
                                                 Dim groupSearchResult As SearchResult = directorySearcher.FindOne
 
-                                                If (groupSearchResult Is Nothing) Then
+                                                If groupSearchResult Is Nothing Then
 
                                                     OnProgressUpdated(Me, New AccountActionEventArgs(String.Empty, String.Empty, "The group " & (currentGroupCanonicalName & " could not be found")))
                                                     ' Continue For applies to the innermost loop, so
@@ -122,7 +122,7 @@ Public Class AccountRemoveAllGroupsAction
                                                 ' Reporting the inner exception gives the
                                                 ' directory's own error text instead of the generic
                                                 ' reflection wrapper message.
-                                                If (Not (ex.InnerException) Is Nothing) Then
+                                                If ex.InnerException IsNot Nothing Then
                                                     OnProgressUpdated(Me, New AccountActionEventArgs(String.Empty, (("Error encountered whilst trying to remove " & (userAccount & (" from group " & (Item & " - "))) & ex.InnerException.Message.Trim)), String.Empty))
                                                 Else
                                                     OnProgressUpdated(Me, New AccountActionEventArgs(String.Empty, (("Error encountered whilst trying to remove " & (userAccount & (" from group " & (Item & " - "))) & ex.Message.Trim)), String.Empty))

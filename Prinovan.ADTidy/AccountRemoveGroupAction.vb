@@ -71,7 +71,7 @@ Public Class AccountRemoveGroupAction
                                     directorySearcher.PropertiesToLoad.Add("primaryGroupID")
 
                                     directorySearchResult = directorySearcher.FindOne
-                                    If (Not (directorySearchResult) Is Nothing) Then
+                                    If directorySearchResult IsNot Nothing Then
 
                                         ' The primary-group test runs before the membership
                                         ' test, so an account whose primary group is this one
@@ -105,7 +105,7 @@ Public Class AccountRemoveGroupAction
 
                                 Catch ex As TargetInvocationException
 
-                                    If (Not (ex.InnerException) Is Nothing) Then
+                                    If ex.InnerException IsNot Nothing Then
                                         OnProgressUpdated(Me, New AccountActionEventArgs(String.Empty, "Error encountered whilst trying to remove the account " & userAccount & " from group " & Me.ParameterString & " - " & ex.InnerException.Message.Trim, String.Empty))
                                     Else
                                         OnProgressUpdated(Me, New AccountActionEventArgs(String.Empty, "Error encountered whilst trying to remove the account " & userAccount & " from group " & Me.ParameterString & " - " & ex.Message.Trim, String.Empty))
