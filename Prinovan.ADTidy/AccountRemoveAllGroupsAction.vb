@@ -90,12 +90,12 @@ Public Class AccountRemoveAllGroupsAction
                                                 ' not taken. The account filter is rebuilt before the
                                                 ' next account. directorySearchResult is a separate
                                                 ' object, so its Path stays valid for the Remove below.
-                                                directorySearcher.Filter = ("(&(ObjectClass=Group)(distinguishedName=" & (Item.Replace("\", "\5c").Replace("*", "\2a").Replace("(", "\28").Replace(")", "\29") & "))"))
+                                                directorySearcher.Filter = "(&(ObjectClass=Group)(distinguishedName=" & Item.Replace("\", "\5c").Replace("*", "\2a").Replace("(", "\28").Replace(")", "\29") & "))"
                                                 Dim groupSearchResult As SearchResult = directorySearcher.FindOne
 
                                                 If groupSearchResult Is Nothing Then
 
-                                                    OnProgressUpdated(Me, New AccountActionEventArgs(String.Empty, String.Empty, "The group " & (currentGroupCanonicalName & " could not be found")))
+                                                    OnProgressUpdated(Me, New AccountActionEventArgs(String.Empty, String.Empty, "The group " & currentGroupCanonicalName & " could not be found"))
                                                     ' Continue For applies to the innermost loop, so
                                                     ' only this group is skipped and the account's other
                                                     ' groups are still processed.
@@ -111,7 +111,7 @@ Public Class AccountRemoveAllGroupsAction
                                                         ' which is why the inner message is unwrapped below.
                                                         groupAccountTarget.Invoke("Remove", New Object() {directorySearchResult.Path})
                                                         accountModifierFlag = True
-                                                        OnProgressUpdated(Me, New AccountActionEventArgs("Successfully removed " & (userAccount & (" from group " & currentGroupCanonicalName)), String.Empty, String.Empty))
+                                                        OnProgressUpdated(Me, New AccountActionEventArgs("Successfully removed " & userAccount & " from group " & currentGroupCanonicalName, String.Empty, String.Empty))
 
                                                     End Using
 
@@ -123,13 +123,13 @@ Public Class AccountRemoveAllGroupsAction
                                                 ' directory's own error text instead of the generic
                                                 ' reflection wrapper message.
                                                 If ex.InnerException IsNot Nothing Then
-                                                    OnProgressUpdated(Me, New AccountActionEventArgs(String.Empty, (("Error encountered whilst trying to remove " & (userAccount & (" from group " & (Item & " - "))) & ex.InnerException.Message.Trim)), String.Empty))
+                                                    OnProgressUpdated(Me, New AccountActionEventArgs(String.Empty, "Error encountered whilst trying to remove " & userAccount & " from group " & Item & " - " & ex.InnerException.Message.Trim, String.Empty))
                                                 Else
-                                                    OnProgressUpdated(Me, New AccountActionEventArgs(String.Empty, (("Error encountered whilst trying to remove " & (userAccount & (" from group " & (Item & " - "))) & ex.Message.Trim)), String.Empty))
+                                                    OnProgressUpdated(Me, New AccountActionEventArgs(String.Empty, "Error encountered whilst trying to remove " & userAccount & " from group " & Item & " - " & ex.Message.Trim, String.Empty))
                                                 End If
 
                                             Catch ex As Exception
-                                                OnProgressUpdated(Me, New AccountActionEventArgs(String.Empty, String.Empty, "Error encountered whilst trying to remove " & (userAccount & (" from group " & (Item & ": "))) & ex.Message))
+                                                OnProgressUpdated(Me, New AccountActionEventArgs(String.Empty, String.Empty, "Error encountered whilst trying to remove " & userAccount & " from group " & Item & ": " & ex.Message))
 
                                             End Try
 

@@ -96,7 +96,7 @@ Public Class AccountRemoveGroupAction
                                         ' is made by the Invoke call itself.
                                         groupAccount.Invoke("Remove", New Object() {directorySearchResult.Path})
                                         Me.AccountsModified += 1
-                                        OnProgressUpdated(Me, New AccountActionEventArgs("Successfully removed " & (userAccount & (" from group " & Me.ParameterString)), String.Empty, String.Empty))
+                                        OnProgressUpdated(Me, New AccountActionEventArgs("Successfully removed " & userAccount & " from group " & Me.ParameterString, String.Empty, String.Empty))
 
                                     Else
                                         OnProgressUpdated(Me, New AccountActionEventArgs(String.Empty, "The account " & userAccount & " could not be found in the domain", String.Empty))
