@@ -82,7 +82,7 @@ Public Class AccountRemoveAllGroupsAction
                                                 ' distinguished name and drops its three-character
                                                 ' "CN=" prefix. For example, CN=Sales,OU=Groups,DC=x
                                                 ' becomes Sales.
-                                                Dim currentGroupCanonicalName As String = Item.Substring(0, Item.IndexOf(",")).Remove(0, 3)
+                                                Dim currentGroupCommonName As String = Item.Substring(0, Item.IndexOf(",")).Remove(0, 3)
                                                 ' The account searcher is reused for the group
                                                 ' lookup, which overwrites its filter. The group is
                                                 ' found by its full distinguished name, as memberOf
@@ -95,7 +95,7 @@ Public Class AccountRemoveAllGroupsAction
 
                                                 If groupSearchResult Is Nothing Then
 
-                                                    OnProgressUpdated(Me, New AccountActionEventArgs(String.Empty, String.Empty, "The group " & currentGroupCanonicalName & " could not be found"))
+                                                    OnProgressUpdated(Me, New AccountActionEventArgs(String.Empty, String.Empty, "The group " & currentGroupCommonName & " could not be found"))
                                                     ' Continue For applies to the innermost loop, so
                                                     ' only this group is skipped and the account's other
                                                     ' groups are still processed.
@@ -111,7 +111,7 @@ Public Class AccountRemoveAllGroupsAction
                                                         ' which is why the inner message is unwrapped below.
                                                         groupAccountTarget.Invoke("Remove", New Object() {directorySearchResult.Path})
                                                         accountModifierFlag = True
-                                                        OnProgressUpdated(Me, New AccountActionEventArgs("Successfully removed " & userAccount & " from group " & currentGroupCanonicalName, String.Empty, String.Empty))
+                                                        OnProgressUpdated(Me, New AccountActionEventArgs("Successfully removed " & userAccount & " from group " & currentGroupCommonName, String.Empty, String.Empty))
 
                                                     End Using
 
