@@ -1035,17 +1035,17 @@ Public Class AccountSearcher
         'so to get an accurate result we need to query as every DC then compare...sigh
 
         'Return the latest of these two values
-        Dim lastLogon1 As Date = ActiveDirectoryHelper.GetDateFromADInterval(UserSearchResult, "lastLogon")
-        Dim lastLogon2 As Date = ActiveDirectoryHelper.GetDateFromADInterval(UserSearchResult, "lastLogonTimeStamp")
+        Dim lastLogon As Date = ActiveDirectoryHelper.GetDateFromADInterval(UserSearchResult, "lastLogon")
+        Dim lastLogonTimestamp As Date = ActiveDirectoryHelper.GetDateFromADInterval(UserSearchResult, "lastLogonTimeStamp")
 
         'Compare the two dates and return the latest of them
-        If DateDiff(DateInterval.Second, lastLogon1, lastLogon2) > 0 Then
+        If DateDiff(DateInterval.Second, lastLogon, lastLogonTimestamp) > 0 Then
 
-            Return lastLogon2
+            Return lastLogonTimestamp
 
         Else
 
-            Return lastLogon1
+            Return lastLogon
 
         End If
 
