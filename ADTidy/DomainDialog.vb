@@ -8,7 +8,7 @@ Public Class DomainDialog
 
     Private Sub OKBtn_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles OKBtn.Click
         ' With no selected node, DialogResult stays unset and the dialog remains open.
-        If Not (Me.DomainTree.SelectedNode Is Nothing) Then
+        If Me.DomainTree.SelectedNode IsNot Nothing Then
             Me.DialogResult = Windows.Forms.DialogResult.OK
         End If
     End Sub
@@ -40,6 +40,6 @@ Public Class DomainDialog
     End Sub
 
     Private Sub DomainTree_AfterSelect(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles DomainTree.AfterSelect
-        Me.OKBtn.Enabled = Not (Me.DomainTree.SelectedNode Is Nothing)
+        Me.OKBtn.Enabled = Me.DomainTree.SelectedNode IsNot Nothing
     End Sub
 End Class
