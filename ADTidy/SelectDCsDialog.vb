@@ -112,7 +112,7 @@ Public Class SelectDCsDialog
 
     End Sub
 
-    Private Delegate Sub SearchFinishedDlgt(ByVal Bool As Boolean, ByVal str As String, ByVal li As List(Of String))
+    Private Delegate Sub SearchFinishedDlgt(ByVal Success As Boolean, ByVal ErrorDetails As String, ByVal DCList As List(Of String))
 
     Private Sub SearchFinished(ByVal Success As Boolean, ByVal ErrorDetails As String, ByVal DCList As List(Of String))
 
