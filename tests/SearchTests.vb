@@ -35,7 +35,7 @@ Public Class StandInCollection
     Implements ICollectionFixture(Of StandInDCs)
 End Class
 
-''' <summary>The search job (issue 5, PLAN jobs 3 and 4) against the stand-in domain localhost.</summary>
+''' <summary>The search against the stand-in domain localhost.</summary>
 <Collection("Stand-in DCs")>
 Public Class SearchTests
 
