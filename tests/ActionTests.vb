@@ -9,8 +9,8 @@ Public Class ActionTests
 
     ''' <summary>Shows a MainForm whose grid holds the named user accounts, none ticked.</summary>
     Private Shared Function MainFormWithAccounts(ParamArray names As String()) As MainForm
-        Dim frm As MainForm = Jobs.OpenMainForm()
-        Jobs.ShowUsers(frm, names.Select(Function(n) New Account With {.AccountName = n}).ToArray())
+        Dim frm As MainForm = MainFormHelpers.OpenMainForm()
+        MainFormHelpers.ShowUsers(frm, names.Select(Function(n) New Account With {.AccountName = n}).ToArray())
         Return frm
     End Function
 
@@ -40,7 +40,7 @@ Public Class ActionTests
                        Ui.WaitUntil(Function() progress.LogBox.Visible)
                        action.Go.Set()
                        Ui.WaitUntil(Function() progress.CancelBtn.Text = "Close")
-                       Ui.WithModals(Sub() progress.SaveBtn.PerformClick(), Sub(f) Jobs.ChooseFile(f, logFile))
+                       Ui.WithModals(Sub() progress.SaveBtn.PerformClick(), Sub(f) MainFormHelpers.ChooseFile(f, logFile))
                        Assert.Equal("Operation Complete", progress.Text)
                    End Using
                End Sub)

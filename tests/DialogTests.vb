@@ -9,7 +9,7 @@ Public Class DialogTests
     <Fact>
     Public Sub SearchSettingsFollowInTheMainLabels()
         Ui.Run(Sub()
-                   Using frm As MainForm = Jobs.OpenMainForm()
+                   Using frm As MainForm = MainFormHelpers.OpenMainForm()
                        Dim titles As List(Of String) = Ui.WithModals(
                            Sub() frm.EditSearchBtn.PerformClick(),
                            Sub(f)
@@ -49,7 +49,7 @@ Public Class DialogTests
     <Fact>
     Public Sub HelpButtonShowsThatPartsHelpText()
         Ui.Run(Sub()
-                   Using frm As MainForm = Jobs.OpenMainForm()
+                   Using frm As MainForm = MainFormHelpers.OpenMainForm()
                        Dim summary As String = Nothing
                        Dim description As String = Nothing
                        Ui.WithModals(Sub() frm.ActionHelpBtn.PerformClick(),
@@ -68,7 +68,7 @@ Public Class DialogTests
     <Fact>
     Public Sub AboutShowsTheProgramVersion()
         Ui.Run(Sub()
-                   Using frm As MainForm = Jobs.OpenMainForm()
+                   Using frm As MainForm = MainFormHelpers.OpenMainForm()
                        Dim version As String = Nothing
                        Ui.WithModals(Sub() frm.AboutToolStripMenuItem.PerformClick(),
                                      Sub(f)
@@ -83,7 +83,7 @@ Public Class DialogTests
     <Fact>
     Public Sub SelectColumnsHidesUntickedColumnsOnOkOnly()
         Ui.Run(Sub()
-                   Using frm As MainForm = Jobs.OpenMainForm()
+                   Using frm As MainForm = MainFormHelpers.OpenMainForm()
                        Dim listed As New List(Of String)
                        For Each result As DialogResult In {DialogResult.Cancel, DialogResult.OK}
                            Ui.WithModals(Sub() frm.SelectColumnsToolStripMenuItem.PerformClick(),

@@ -9,9 +9,9 @@ Public Class ExportTests
         Directory.CreateDirectory(folder)
         Dim file As String = Nothing
         Try
-            Dim titles As List(Of String) = Jobs.WithMainForm(
+            Dim titles As List(Of String) = MainFormHelpers.WithMainForm(
                 Sub(frm)
-                    Jobs.ShowUsers(frm, New Account With {.AccountName = "amy", .FirstName = "Amy ""AJ""", .Surname = "Smith, Jr", .Container = "OU=Staff,DC=localhost"},
+                    MainFormHelpers.ShowUsers(frm, New Account With {.AccountName = "amy", .FirstName = "Amy ""AJ""", .Surname = "Smith, Jr", .Container = "OU=Staff,DC=localhost"},
                                    New Account With {.AccountName = "bob"}, New Account With {.AccountName = "cat"})
 
                     ' Ticked rows only, through the Export to CSV action.
@@ -25,8 +25,8 @@ Public Class ExportTests
                     file = Path.Combine(folder, "all.csv")
                     frm.ExportAllBtn.PerformClick()
                     Assert.Equal({"amy", "bob", "cat"}, IO.File.ReadAllLines(file).Skip(1).Select(Function(l) l.Split(","c)(0).Trim(""""c)))
-                    Assert.Empty(Jobs.Ticked(frm))
-                End Sub, Jobs.Respond(Function() file))
+                    Assert.Empty(MainFormHelpers.Ticked(frm))
+                End Sub, MainFormHelpers.Respond(Function() file))
             Assert.Equal({"Save As", "Operation Complete: CSV file saved successfully", "Save As", "Operation Complete: CSV file saved successfully"}, titles)
         Finally
             Directory.Delete(folder, True)

@@ -2,7 +2,7 @@ Public Class PreferencesTests
 
     <Fact>
     Public Sub OkSavesThePreferencesAndTheMainWindowAppliesThem()
-        Dim titles As List(Of String) = Jobs.WithMainForm(
+        Dim titles As List(Of String) = MainFormHelpers.WithMainForm(
             Sub(frm)
                 Assert.True(frm.ActionHelpBtn.Visible AndAlso frm.SelectionHelpBtn.Visible)
                 frm.PreferencesToolStripMenuItem.PerformClick()

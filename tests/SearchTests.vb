@@ -43,7 +43,7 @@ Public Class SearchTests
 
     ''' <summary>Opens MainForm and loads a settings file through its own LoadSettings (on the UI thread).</summary>
     Private Shared Function OpenWithSettings(ByVal xml As String) As MainForm
-        Dim frm As MainForm = Jobs.OpenMainForm()
+        Dim frm As MainForm = MainFormHelpers.OpenMainForm()
         Ui.WithModals(Sub() Ui.Invoke(frm, "LoadSettings", xml))
         Return frm
     End Function

@@ -7,7 +7,7 @@ Public Class SettingsFileTests
     Public Sub SaveAndLoadKeepEverySetting()
         Dim file As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() & ".xml")
         Try
-            Dim titles As List(Of String) = Jobs.WithMainForm(
+            Dim titles As List(Of String) = MainFormHelpers.WithMainForm(
                 Sub(frm)
                     Dim s As AccountSearcher = DirectCast(Ui.GetMember(frm, "Searcher"), AccountSearcher)
                     s.DomainName = "localhost"
@@ -41,7 +41,7 @@ Public Class SettingsFileTests
                 Sub(f)
                     ' The password is not in the file, so loading asks for it.
                     Dim credentials As ADTidy.CredentialsDialog = TryCast(f, ADTidy.CredentialsDialog)
-                    If credentials Is Nothing Then Jobs.Respond(Function() file)(f) : Return
+                    If credentials Is Nothing Then MainFormHelpers.Respond(Function() file)(f) : Return
                     credentials.PasswordBox.Text = "pw"
                     credentials.OKBtn.PerformClick()
                 End Sub)
@@ -58,7 +58,7 @@ Public Class SettingsFileTests
         Dim file As String = Path.GetTempFileName()
         IO.File.WriteAllText(file, xml)
         Try
-            Dim titles As List(Of String) = Jobs.WithMainForm(
+            Dim titles As List(Of String) = MainFormHelpers.WithMainForm(
                 Sub(frm)
                     Dim before As Object = Ui.GetMember(frm, "Searcher")
                     Ui.Invoke(frm, "LoadSettings", file)

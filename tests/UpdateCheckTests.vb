@@ -40,7 +40,7 @@ Public Class UpdateCheckTests
         WebRequest.DefaultWebProxy = WebRequest.GetSystemWebProxy()
         Try
             Dim answered As Integer = 0
-            Dim titles As List(Of String) = Jobs.WithMainForm(
+            Dim titles As List(Of String) = MainFormHelpers.WithMainForm(
                 Sub(frm)
                     Ui.WaitUntil(Function() answered = 2) ' the check at launch, on its own thread
                     frm.CheckForUpdatesToolStripMenuItem.PerformClick()
@@ -52,7 +52,7 @@ Public Class UpdateCheckTests
                 End Sub,
                 Sub(f)
                     answered += 1
-                    Jobs.Press(f, "Yes", "OK")
+                    MainFormHelpers.Press(f, "Yes", "OK")
                 End Sub, checkForUpdates:=True)
             Assert.Equal({NewVersion, NoBrowser, NewVersion, NoBrowser, "No Updates Available: No update is available - you are running the latest version of AD Tidy"}, titles.Take(5))
             Assert.StartsWith("Error Checking For Updates: The following error was encountered whilst trying to check for updates: ", titles(5))

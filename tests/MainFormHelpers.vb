@@ -1,10 +1,10 @@
 Imports Prinovan.ADTidy
 
 ''' <summary>
-''' Helpers for the job tests: a shown MainForm, results put in its grid, and message boxes and
-''' Mono's file dialogs answered as a user would, by their buttons.
+''' Helpers for the tests that drive MainForm: a shown MainForm, results put in its grid, and
+''' message boxes and Mono's file dialogs answered as a user would, by their buttons.
 ''' </summary>
-Friend Module Jobs
+Friend Module MainFormHelpers
 
     ''' <summary>
     ''' Shows a new MainForm (no domain look-up at start; no update check unless asked) and runs
