@@ -354,7 +354,7 @@ Partial Public Class MainWindow
 
 
         'Set filter
-        If Format = ResultsExporter.ExportFormat.CommaSeparatedValues Then
+        If Format = ResultsExporter.ExportFormat.Csv Then
             Dialog.Filter = "CSV Files (*.csv)|*.csv"
         Else
             MessageBox.Show("The Free Edition of AD Tidy only supports exporting to CSV file", "Feature Not Available", MessageBoxButton.OK, MessageBoxImage.Information)
