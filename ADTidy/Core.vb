@@ -154,41 +154,41 @@ Friend Class Core
 
     ''' <summary>
     ''' Returns Nothing for any action type not listed here. Every call creates a new BitmapImage.
-    ''' RemoveAllGroupMembership and RemoveAccountFromGroup share one icon.
+    ''' RemoveFromAllGroups and RemoveFromGroup share one icon.
     ''' </summary>
     Public Shared Function GetSmallIconForAction(Type As AccountAction.ActionType) As ImageSource
         Select Case Type
-            Case AccountAction.ActionType.AddAccountToGroup
+            Case AccountAction.ActionType.AddToGroup
                 Return New BitmapImage(New Uri("\..\Images\group_add_16.png", UriKind.Relative))
-            Case AccountAction.ActionType.ChangeAccountDescription
+            Case AccountAction.ActionType.ClearLdapAttribute
                 Return New BitmapImage(New Uri("\..\Images\book_close_16.png", UriKind.Relative))
-            Case AccountAction.ActionType.DeleteAccount
+            Case AccountAction.ActionType.Delete
                 Return New BitmapImage(New Uri("\..\Images\trash_16.png", UriKind.Relative))
-            Case AccountAction.ActionType.DeleteEmptyFolders
+            Case AccountAction.ActionType.DeleteHomeDrive
                 Return New BitmapImage(New Uri("\..\Images\folder_close_16.png", UriKind.Relative))
-            Case AccountAction.ActionType.DisableAccount
+            Case AccountAction.ActionType.Disable
                 Return New BitmapImage(New Uri("\..\Images\close_16.png", UriKind.Relative))
-            Case AccountAction.ActionType.EnableAccount
+            Case AccountAction.ActionType.Enable
                 Return New BitmapImage(New Uri("\..\Images\user_ok_16.png", UriKind.Relative))
-            Case AccountAction.ActionType.AddMail
+            Case AccountAction.ActionType.ExportToFile
                 Return New BitmapImage(New Uri("\..\Images\attach_next_16.png", UriKind.Relative))
-            Case AccountAction.ActionType.MoveAccount
+            Case AccountAction.ActionType.ExternalScript
                 Return New BitmapImage(New Uri("\..\Images\window_next_16.png", UriKind.Relative))
-            Case AccountAction.ActionType.DeleteMail
+            Case AccountAction.ActionType.HideFromGal
                 Return New BitmapImage(New Uri("\..\Images\contacts_delete_16.png", UriKind.Relative))
-            Case AccountAction.ActionType.MoveEmptyFolders
+            Case AccountAction.ActionType.Move
                 Return New BitmapImage(New Uri("\..\Images\folder_next_16.png", UriKind.Relative))
-            Case AccountAction.ActionType.RemoveAllGroupMembership
+            Case AccountAction.ActionType.RemoveFromAllGroups
                 Return New BitmapImage(New Uri("\..\Images\group_close_16.png", UriKind.Relative))
-            Case AccountAction.ActionType.RemoveAccountFromGroup
+            Case AccountAction.ActionType.RemoveFromGroup
                 Return New BitmapImage(New Uri("\..\Images\group_close_16.png", UriKind.Relative))
-            Case AccountAction.ActionType.SetAccountNotes
+            Case AccountAction.ActionType.SetDescription
                 Return New BitmapImage(New Uri("\..\Images\write_16.png", UriKind.Relative))
-            Case AccountAction.ActionType.SetAccountExpiryDate
+            Case AccountAction.ActionType.SetExpiryDate
                 Return New BitmapImage(New Uri("\..\Images\calendar_write_16.png", UriKind.Relative))
-            Case AccountAction.ActionType.DeletePassword
+            Case AccountAction.ActionType.SetPasswordNeverExpire
                 Return New BitmapImage(New Uri("\..\Images\password_regenerator_delete_16.png", UriKind.Relative))
-            Case AccountAction.ActionType.RegeneratePassword
+            Case AccountAction.ActionType.SetRandomPassword
                 Return New BitmapImage(New Uri("\..\Images\password_regenerator_refresh_16.png", UriKind.Relative))
             Case Else
                 Return Nothing
@@ -203,15 +203,15 @@ Friend Class Core
     ''' </summary>
     Public Shared Function ShowActionParameterEntryDialog(CurrentAction As AccountAction, Domain As String, Username As String, Password As String) As Boolean
         Select Case CurrentAction.Type
-            Case AccountAction.ActionType.AddAccountToGroup
-                ' AddAccountToGroup, ChangeAccountDescription, MoveEmptyFolders and
-                ' RemoveAccountFromGroup pass the domain and credentials to the dialog.
-                ' MoveAccount, SetAccountNotes and AddMail do not.
+            Case AccountAction.ActionType.AddToGroup
+                ' AddToGroup, ClearLdapAttribute, Move and
+                ' RemoveFromGroup pass the domain and credentials to the dialog.
+                ' ExternalScript, SetDescription and ExportToFile do not.
                 Dim PasswordModal As New EnterTextParameterDialog
                 PasswordModal.Domain = Domain
                 PasswordModal.Username = Username
                 PasswordModal.Password = Password
-                PasswordModal.EditingType = AccountAction.ActionType.AddAccountToGroup
+                PasswordModal.EditingType = AccountAction.ActionType.AddToGroup
                 ' A stored value prefills the dialog only when the action is not set to prompt
                 ' each time.
                 If CurrentAction.PromptForValue = False AndAlso CurrentAction.ActionParameter IsNot Nothing Then
@@ -223,7 +223,7 @@ Friend Class Core
                     CurrentAction.ActionParameter = PasswordModal.SpecifiedText
                     Return True
                 End If
-            Case AccountAction.ActionType.ChangeAccountDescription
+            Case AccountAction.ActionType.ClearLdapAttribute
                 Dim PasswordModal As New EnterTextParameterDialog
                 PasswordModal.Domain = Domain
                 PasswordModal.Username = Username
@@ -231,16 +231,16 @@ Friend Class Core
                 If CurrentAction.PromptForValue = False AndAlso CurrentAction.ActionParameter IsNot Nothing Then
                     PasswordModal.SpecifiedText = CurrentAction.ActionParameter
                 End If
-                PasswordModal.EditingType = AccountAction.ActionType.ChangeAccountDescription
+                PasswordModal.EditingType = AccountAction.ActionType.ClearLdapAttribute
                 If PasswordModal.ShowDialog.GetValueOrDefault = True Then
                     CurrentAction.ActionParameter = PasswordModal.SpecifiedText
                     Return True
                 End If
-            Case AccountAction.ActionType.MoveAccount
+            Case AccountAction.ActionType.ExternalScript
                 Dim PasswordModal As New EnterTextParameterDialog
-                PasswordModal.EditingType = AccountAction.ActionType.MoveAccount
+                PasswordModal.EditingType = AccountAction.ActionType.ExternalScript
                 If CurrentAction.PromptForValue = False AndAlso CurrentAction.ActionParameter IsNot Nothing Then
-                    ' A MoveAccount parameter must be a List(Of String). Item 0 is the target and
+                    ' An ExternalScript parameter must be a List(Of String). Item 0 is the script and
                     ' an optional item 1 holds the extra arguments. Any other stored type makes
                     ' DirectCast throw an InvalidCastException, and this method does not catch it.
                     Dim ActionParams = DirectCast(CurrentAction.ActionParameter, Generic.List(Of String))
@@ -263,12 +263,12 @@ Friend Class Core
                     CurrentAction.ActionParameter = ValueToSet
                     Return True
                 End If
-            Case AccountAction.ActionType.MoveEmptyFolders
+            Case AccountAction.ActionType.Move
                 Dim PasswordModal As New EnterTextParameterDialog
                 PasswordModal.Domain = Domain
                 PasswordModal.Username = Username
                 PasswordModal.Password = Password
-                PasswordModal.EditingType = AccountAction.ActionType.MoveEmptyFolders
+                PasswordModal.EditingType = AccountAction.ActionType.Move
                 If CurrentAction.PromptForValue = False AndAlso CurrentAction.ActionParameter IsNot Nothing Then
                     PasswordModal.SpecifiedText = CurrentAction.ActionParameter
                 End If
@@ -276,12 +276,12 @@ Friend Class Core
                     CurrentAction.ActionParameter = PasswordModal.SpecifiedText
                     Return True
                 End If
-            Case AccountAction.ActionType.RemoveAccountFromGroup
+            Case AccountAction.ActionType.RemoveFromGroup
                 Dim PasswordModal As New EnterTextParameterDialog
                 PasswordModal.Domain = Domain
                 PasswordModal.Username = Username
                 PasswordModal.Password = Password
-                PasswordModal.EditingType = AccountAction.ActionType.RemoveAccountFromGroup
+                PasswordModal.EditingType = AccountAction.ActionType.RemoveFromGroup
                 If CurrentAction.PromptForValue = False AndAlso CurrentAction.ActionParameter IsNot Nothing Then
                     PasswordModal.SpecifiedText = CurrentAction.ActionParameter
                 End If
@@ -289,9 +289,9 @@ Friend Class Core
                     CurrentAction.ActionParameter = PasswordModal.SpecifiedText
                     Return True
                 End If
-            Case AccountAction.ActionType.SetAccountNotes
+            Case AccountAction.ActionType.SetDescription
                 Dim PasswordModal As New EnterTextParameterDialog
-                PasswordModal.EditingType = AccountAction.ActionType.SetAccountNotes
+                PasswordModal.EditingType = AccountAction.ActionType.SetDescription
                 If CurrentAction.PromptForValue = False AndAlso CurrentAction.ActionParameter IsNot Nothing Then
                     PasswordModal.SpecifiedText = CurrentAction.ActionParameter
                 End If
@@ -299,7 +299,7 @@ Friend Class Core
                     CurrentAction.ActionParameter = PasswordModal.SpecifiedText
                     Return True
                 End If
-            Case AccountAction.ActionType.SetAccountExpiryDate
+            Case AccountAction.ActionType.SetExpiryDate
                 Dim PasswordModal As New EnterExpiryDateDialog
                 If CurrentAction.PromptForValue = False AndAlso CurrentAction.ActionParameter IsNot Nothing Then
                     ' For expiry, 0 means never expire. Any other value is a UTC Windows file
@@ -321,9 +321,9 @@ Friend Class Core
                     End If
                     Return True
                 End If
-            Case AccountAction.ActionType.AddMail
+            Case AccountAction.ActionType.ExportToFile
                 Dim PasswordModal As New EnterTextParameterDialog
-                PasswordModal.EditingType = AccountAction.ActionType.AddMail
+                PasswordModal.EditingType = AccountAction.ActionType.ExportToFile
                 If CurrentAction.PromptForValue = False AndAlso CurrentAction.ActionParameter IsNot Nothing Then
                     PasswordModal.SpecifiedText = CurrentAction.ActionParameter
                 End If

@@ -34,7 +34,7 @@ Public Class EnterTextParameterDialog
             ' If the user hasn't entered a valid string, then
             ' demand that they do
             '
-            If EditingType = AccountAction.ActionType.SetAdDescription Then
+            If EditingType = AccountAction.ActionType.SetDescription Then
                 MessageBox.Show("Please enter a text value to set the new description to. If you want to set the description to nothing then consider using the Clear LDAP Attribute Value action instead and specifying ""description"" as the LDAP attribute to be cleared", "No Text Entered", MessageBoxButton.OK, MessageBoxImage.Warning)
                 ' Exit Sub without setting DialogResult keeps the dialog open.
                 Exit Sub
@@ -48,10 +48,10 @@ Public Class EnterTextParameterDialog
             ElseIf EditingType = AccountAction.ActionType.ExternalScript Then
                 MessageBox.Show("Please specify a script file path", "No Script Specified", MessageBoxButton.OK, MessageBoxImage.Warning)
                 Exit Sub
-            ElseIf EditingType = AccountAction.ActionType.MoveAccounts Then
+            ElseIf EditingType = AccountAction.ActionType.Move Then
                 MessageBox.Show("Please select the container to move accounts to by using the Select Container button", "No Container Selected", MessageBoxButton.OK, MessageBoxImage.Warning)
                 Exit Sub
-            ElseIf EditingType = AccountAction.ActionType.ExportCsvFile Then
+            ElseIf EditingType = AccountAction.ActionType.ExportToFile Then
                 MessageBox.Show("Please specify the file to export to", "No File Specified", MessageBoxButton.OK, MessageBoxImage.Warning)
                 Exit Sub
             End If
@@ -170,7 +170,7 @@ Public Class EnterTextParameterDialog
             Me.ArgumentsPanel.Visibility = Windows.Visibility.Visible
             ' Arguments is only restored here, to match its only write in OKBtn_Click.
             Me.ArgumentBox.Text = Me.Arguments
-        ElseIf EditingType = AccountAction.ActionType.MoveAccounts Then
+        ElseIf EditingType = AccountAction.ActionType.Move Then
             Me.Title = "Move Accounts"
             Me.TitleImg.Source = New BitmapImage(New Uri("\..\Images\folder_next_48.png", UriKind.Relative))
             Me.PromptLbl.Text = "Move each account to the following container: "
@@ -186,7 +186,7 @@ Public Class EnterTextParameterDialog
             Me.BrowseBtn.Visibility = Windows.Visibility.Visible
             Me.BrowseBtnLbl.Text = "Select Container"
             Me.OrgImg.Source = Prinovan.ActiveDirectory.Icons.OrgImage
-        ElseIf EditingType = AccountAction.ActionType.ExportCsvFile Then
+        ElseIf EditingType = AccountAction.ActionType.ExportToFile Then
             Me.Title = "Export To File"
             Me.TitleImg.Source = New BitmapImage(New Uri("\..\Images\csv_48.png", UriKind.Relative))
             Me.PromptLbl.Text = "Export visibile columns for each account to the following file: "
@@ -271,7 +271,7 @@ Public Class EnterTextParameterDialog
                 If browseDialog.ShowDialog Then
                     Me.ValueBox.Text = browseDialog.FileName
                 End If
-            ElseIf EditingType = AccountAction.ActionType.MoveAccounts Then
+            ElseIf EditingType = AccountAction.ActionType.Move Then
                 '
                 ' When selecting a container to move to, given the user the option of
                 ' selecting from the domain (but containers only)
@@ -287,7 +287,7 @@ Public Class EnterTextParameterDialog
                     ' value is the move target.
                     Me.ValueBox.Text = browseDialog.SelectedContainer
                 End If
-            ElseIf EditingType = AccountAction.ActionType.ExportCsvFile Then
+            ElseIf EditingType = AccountAction.ActionType.ExportToFile Then
                 '
                 ' To expor to file, use a SaveFileDialog to allow
                 ' then specify file name and also autogenerate

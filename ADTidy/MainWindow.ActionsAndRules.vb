@@ -60,7 +60,7 @@ Partial Public Class MainWindow
             For Each Action As AccountAction In Sequence.Actions
                 ' A sequence containing an ExecuteCommand action is refused as a whole, even if
                 ' its other actions are allowed.
-                If Action.Type = AccountAction.ActionType.ExecuteCommand Then
+                If Action.Type = AccountAction.ActionType.ExternalScript Then
                     MessageBox.Show("The External Script action is only available in the Standard Edition of AD " & _
                                     "Tidy", "Feature Not Available", MessageBoxButton.OK, MessageBoxImage.Information)
                     Exit Sub
@@ -132,26 +132,26 @@ Partial Public Class MainWindow
 
     Private Sub DisableBtn_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) _
     Handles DisableBtn.Click
-        PerformAction(AccountAction.ActionType.DisableAccount)
+        PerformAction(AccountAction.ActionType.Disable)
     End Sub
 
     Private Sub EnableActionBtn_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
-        PerformAction(AccountAction.ActionType.EnableAccount)
+        PerformAction(AccountAction.ActionType.Enable)
     End Sub
 
     Private Sub DeleteActionBtn_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) _
     Handles DeleteActionBtn.Click
-        PerformAction(AccountAction.ActionType.DeleteAccount)
+        PerformAction(AccountAction.ActionType.Delete)
     End Sub
 
     Private Sub RemoveAllGroupsActionBtn_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) _
     Handles RemoveAllGroupsActionBtn.Click
-        PerformAction(AccountAction.ActionType.ClearAllGroups)
+        PerformAction(AccountAction.ActionType.RemoveFromAllGroups)
     End Sub
 
     Private Sub MoveActionBtn_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) _
     Handles MoveActionBtn.Click
-        PerformAction(AccountAction.ActionType.MoveAccount)
+        PerformAction(AccountAction.ActionType.Move)
     End Sub
 
     Private Sub ConnectionSettingsBtn_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) _
@@ -169,16 +169,16 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub ClearLdapValueActionBtn_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
-        PerformAction(AccountAction.ActionType.ClearLdapValue)
+        PerformAction(AccountAction.ActionType.ClearLdapAttribute)
     End Sub
 
     Private Sub PasswordNeverExpireActionBtn_Click(ByVal sender As System.Object, _
                                                    ByVal e As System.Windows.RoutedEventArgs)
-        PerformAction(AccountAction.ActionType.PasswordNeverExpire)
+        PerformAction(AccountAction.ActionType.SetPasswordNeverExpire)
     End Sub
 
     Private Sub DeleteHomeFolderActionBtn_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
-        PerformAction(AccountAction.ActionType.DeleteHomeFolder)
+        PerformAction(AccountAction.ActionType.DeleteHomeDrive)
     End Sub
 
     Private Sub HideFromGalActionBtn_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
@@ -192,7 +192,7 @@ Partial Public Class MainWindow
 
     Private Sub SetRandomPasswordActionBtn_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) _
     Handles SetRandomPasswordActionBtn.Click
-        PerformAction(AccountAction.ActionType.RandomPassword)
+        PerformAction(AccountAction.ActionType.SetRandomPassword)
     End Sub
 
     Private Sub SetExpiryDateActionBtn_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) _
@@ -202,7 +202,7 @@ Partial Public Class MainWindow
 
     Private Sub ExternalScriptActionBtn_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) _
     Handles ExternalScriptActionBtn.Click
-        PerformAction(AccountAction.ActionType.ExecuteCommand)
+        PerformAction(AccountAction.ActionType.ExternalScript)
     End Sub
 
     Private Sub AddToGroupActionBtn_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) _
