@@ -19,9 +19,9 @@ Public Class ActionStatusToDisplayTextConverter
         Select Case _type
             Case ActionResultItem.ActionStatus.Cancelled
                 Return "Cancelled"
-            Case ActionResultItem.ActionStatus.Completed
+            Case ActionResultItem.ActionStatus.CompletedSuccessfully
                 Return "Completed Successfully"
-            Case ActionResultItem.ActionStatus.Error
+            Case ActionResultItem.ActionStatus.ErrorsEncountered
                 Return "Errors Encountered"
             Case ActionResultItem.ActionStatus.Informational
                 Return "Informational"
@@ -61,9 +61,9 @@ Public Class ActionStatusToIconConverter
                 ' Each call builds a new BitmapImage from a relative URI, so rows with the same
                 ' status each load their own image object.
                 Return New System.Windows.Media.Imaging.BitmapImage(New Uri("\..\Images\hijack_16.png", UriKind.Relative))
-            Case ActionResultItem.ActionStatus.Completed
+            Case ActionResultItem.ActionStatus.CompletedSuccessfully
                 Return New System.Windows.Media.Imaging.BitmapImage(New Uri("\..\Images\ok_16.png", UriKind.Relative))
-            Case ActionResultItem.ActionStatus.Error
+            Case ActionResultItem.ActionStatus.ErrorsEncountered
                 Return New System.Windows.Media.Imaging.BitmapImage(New Uri("\..\Images\close_16.png", UriKind.Relative))
             Case ActionResultItem.ActionStatus.Informational
                 Return New System.Windows.Media.Imaging.BitmapImage(New Uri("\..\Images\info_16.png", UriKind.Relative))

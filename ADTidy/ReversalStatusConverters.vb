@@ -2,7 +2,7 @@ Imports System.Windows.Data
 Imports Prinovan.ADTidy.Shared
 
 ''' <summary>
-''' LocatingAccount and Reversing share next_16.png, so the two in-progress states look alike; only
+''' LocatingAccount and ReversingAction share next_16.png, so the two in-progress states look alike; only
 ''' the text converter tells them apart.
 ''' </summary>
 <ValueConversion(GetType(ActionReversalItem.ReversalStatus), GetType(System.Windows.Media.Imaging.BitmapFrame))>
@@ -18,12 +18,12 @@ Public Class ReversalStatusToIconConverter
         Dim _type As ActionReversalItem.ReversalStatus = DirectCast(value, ActionReversalItem.ReversalStatus)
         Select Case _type
             Case ActionReversalItem.ReversalStatus.Cancelled
-                ' Cancelled and Completed use the same icons as the matching ActionStatus values,
+                ' Cancelled and CompletedSuccessfully use the same icons as the matching ActionStatus values,
                 ' so results and reversals look consistent side by side.
                 Return New System.Windows.Media.Imaging.BitmapImage(New Uri("\..\Images\hijack_16.png", UriKind.Relative))
-            Case ActionReversalItem.ReversalStatus.Completed
+            Case ActionReversalItem.ReversalStatus.CompletedSuccessfully
                 Return New System.Windows.Media.Imaging.BitmapImage(New Uri("\..\Images\ok_16.png", UriKind.Relative))
-            Case ActionReversalItem.ReversalStatus.Error
+            Case ActionReversalItem.ReversalStatus.ErrorEncountered
                 Return New System.Windows.Media.Imaging.BitmapImage(New Uri("\..\Images\close_16.png", UriKind.Relative))
             Case ActionReversalItem.ReversalStatus.LocatingAccount
                 Return New System.Windows.Media.Imaging.BitmapImage(New Uri("\..\Images\next_16.png", UriKind.Relative))
@@ -31,7 +31,7 @@ Public Class ReversalStatusToIconConverter
                 Return New System.Windows.Media.Imaging.BitmapImage(New Uri("\..\Images\info_16.png", UriKind.Relative))
             Case ActionReversalItem.ReversalStatus.Pending
                 Return New System.Windows.Media.Imaging.BitmapImage(New Uri("\..\Images\sandclock_16.png", UriKind.Relative))
-            Case ActionReversalItem.ReversalStatus.Reversing
+            Case ActionReversalItem.ReversalStatus.ReversingAction
                 Return New System.Windows.Media.Imaging.BitmapImage(New Uri("\..\Images\next_16.png", UriKind.Relative))
             Case Else
                 Return Nothing
@@ -64,9 +64,9 @@ Public Class ReversalStatusToTextConverter
         Select Case _type
             Case ActionReversalItem.ReversalStatus.Cancelled
                 Return "Cancelled"
-            Case ActionReversalItem.ReversalStatus.Completed
+            Case ActionReversalItem.ReversalStatus.CompletedSuccessfully
                 Return "Completed successfully"
-            Case ActionReversalItem.ReversalStatus.Error
+            Case ActionReversalItem.ReversalStatus.ErrorEncountered
                 Return "Error encountered"
             Case ActionReversalItem.ReversalStatus.LocatingAccount
                 Return "Locating account"
@@ -74,7 +74,7 @@ Public Class ReversalStatusToTextConverter
                 Return "Ready"
             Case ActionReversalItem.ReversalStatus.Pending
                 Return "Pending"
-            Case ActionReversalItem.ReversalStatus.Reversing
+            Case ActionReversalItem.ReversalStatus.ReversingAction
                 Return "Reversing action"
             Case Else
                 Return Nothing
