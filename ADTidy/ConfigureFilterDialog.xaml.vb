@@ -355,12 +355,12 @@ Public Class ConfigureFilterDialog
             ' becomes OR.
             If SelectedItem.Index = 0 Then
                 MessageBox.Show("As this condition is the first condition in this group, it does not have an operator combining it with a previous condition", "No Operator", MessageBoxButton.OK, MessageBoxImage.Information)
-            ElseIf SelectedItem.OperatorToPrevious = FilterCondition.FilterCombinationOperator.OR Then
+            ElseIf SelectedItem.OperatorToPrevious = FilterCondition.FilterCombinationOperator.OrOperator Then
                 'Change OR to AND
-                SelectedItem.OperatorToPrevious = FilterCondition.FilterCombinationOperator.AND
+                SelectedItem.OperatorToPrevious = FilterCondition.FilterCombinationOperator.AndOperator
             Else
                 'Change AND to OR
-                SelectedItem.OperatorToPrevious = FilterCondition.FilterCombinationOperator.OR
+                SelectedItem.OperatorToPrevious = FilterCondition.FilterCombinationOperator.OrOperator
             End If
         End If
     End Sub
@@ -398,7 +398,7 @@ Public Class ConfigureFilterDialog
             Exit Sub
         End If
         'Add the new item
-        AddNewItemToTree(New FilterCondition With {.IsGroup = True, .OperatorToPrevious = FilterCondition.FilterCombinationOperator.AND})
+        AddNewItemToTree(New FilterCondition With {.IsGroup = True, .OperatorToPrevious = FilterCondition.FilterCombinationOperator.AndOperator})
     End Sub
 
     Private Sub RemoveBtn_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles RemoveBtn.Click

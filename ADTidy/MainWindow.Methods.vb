@@ -127,7 +127,7 @@ Partial Public Class MainWindow
                     If _CurrentSettings.IncludedAttributes.Contains(AdAttribute.FromType(AdAttribute.AttributeType.LastLogonDomainController)) Then
 
                         'Check if last logon dc field would be populated based on last logon calculation method used
-                        If _CurrentSettings.LastLogonCalculation = ReportSettings.LastLogonCollectionType.LastLogonTimestampOnly Then
+                        If _CurrentSettings.LastLogonCalculation = ReportSettings.LastLogonCollectionType.LastLogonTimeStamp Then
                             DcPieChartLbl.Text = "Last logon DC chart not available when using last logon collection method of ""LastLogonTimeStamp only"""
                         Else
 
