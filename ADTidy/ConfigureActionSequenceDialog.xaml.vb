@@ -97,7 +97,7 @@ Partial Public Class ConfigureActionSequenceDialog
             Dim newAction = action.Copy
             If newAction.RequiresParameter = True Then
                 ' In rule mode the question is skipped and the value is always entered now.
-                If IsInRuleMode = True OrElse MessageBox.Show("This action requires a parameter to be entered as input, would you like to enter a value now so that the same value is always used when this sequence is executed?" & Chr(13) & Chr(10) & "Click Yes to hard code a value into the action sequence. Click No to be prompted to enter a value for the parameter each time you run the sequence", "Hard Code Parameter Value In Sequence?", MessageBoxButton.YesNo, MessageBoxImage.Question) = Windows.MessageBoxResult.Yes Then
+                If IsInRuleMode = True OrElse MessageBox.Show("This action requires a parameter to be entered as input, would you like to enter a value now so that the same value is always used when this sequence is executed?" & vbCrLf & "Click Yes to hard code a value into the action sequence. Click No to be prompted to enter a value for the parameter each time you run the sequence", "Hard Code Parameter Value In Sequence?", MessageBoxButton.YesNo, MessageBoxImage.Question) = Windows.MessageBoxResult.Yes Then
                     newAction.PromptForValue = False
                     ' Cancelling the entry dialog abandons the add, so nothing reaches the list.
                     If Core.ShowActionParameterEntryDialog(newAction, Domain, Username, Password) = False Then
