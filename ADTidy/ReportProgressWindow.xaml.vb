@@ -247,7 +247,7 @@ Partial Public Class ReportProgressWindow
             ' Auto-close happens only when no warning, error or exception was seen and the box is
             ' checked. An unset IsChecked counts as not checked. Setting DialogResult closes the
             ' window, and Closing then saves the preference.
-            If If(_ErrorsOrWarningsEncountered, False, Me.AutoCloseChk.IsChecked) Then
+            If Not _ErrorsOrWarningsEncountered AndAlso Me.AutoCloseChk.IsChecked Then
                 If _Reporter.Cancelled Then
                     Me.DialogResult = False
                 Else
