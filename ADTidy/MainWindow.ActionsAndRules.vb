@@ -12,7 +12,6 @@ Imports Infragistics.Documents.Report.Core
 Imports Infragistics.Documents.Report.Section
 Imports Infragistics.Documents.Report.Text
 Imports Infragistics.Windows.Ribbon
-Imports Microsoft.VisualBasic.CompilerServices
 Imports Microsoft.Win32
 
 Partial Public Class MainWindow
