@@ -207,128 +207,128 @@ Friend Class Core
                 ' AddToGroup, ClearLdapAttribute, Move and
                 ' RemoveFromGroup pass the domain and credentials to the dialog.
                 ' ExternalScript, SetDescription and ExportToFile do not.
-                Dim PasswordModal As New EnterTextParameterDialog
-                PasswordModal.Domain = Domain
-                PasswordModal.Username = Username
-                PasswordModal.Password = Password
-                PasswordModal.EditingType = AccountAction.ActionType.AddToGroup
+                Dim ParameterDialog As New EnterTextParameterDialog
+                ParameterDialog.Domain = Domain
+                ParameterDialog.Username = Username
+                ParameterDialog.Password = Password
+                ParameterDialog.EditingType = AccountAction.ActionType.AddToGroup
                 ' A stored value prefills the dialog only when the action is not set to prompt
                 ' each time.
                 If CurrentAction.PromptForValue = False AndAlso CurrentAction.ActionParameter IsNot Nothing Then
-                    PasswordModal.SpecifiedText = CurrentAction.ActionParameter
+                    ParameterDialog.SpecifiedText = CurrentAction.ActionParameter
                 End If
                 ' GetValueOrDefault turns a Nothing DialogResult into False, so closing the window
                 ' counts as cancelling.
-                If PasswordModal.ShowDialog.GetValueOrDefault = True Then
-                    CurrentAction.ActionParameter = PasswordModal.SpecifiedText
+                If ParameterDialog.ShowDialog.GetValueOrDefault = True Then
+                    CurrentAction.ActionParameter = ParameterDialog.SpecifiedText
                     Return True
                 End If
             Case AccountAction.ActionType.ClearLdapAttribute
-                Dim PasswordModal As New EnterTextParameterDialog
-                PasswordModal.Domain = Domain
-                PasswordModal.Username = Username
-                PasswordModal.Password = Password
+                Dim ParameterDialog As New EnterTextParameterDialog
+                ParameterDialog.Domain = Domain
+                ParameterDialog.Username = Username
+                ParameterDialog.Password = Password
                 If CurrentAction.PromptForValue = False AndAlso CurrentAction.ActionParameter IsNot Nothing Then
-                    PasswordModal.SpecifiedText = CurrentAction.ActionParameter
+                    ParameterDialog.SpecifiedText = CurrentAction.ActionParameter
                 End If
-                PasswordModal.EditingType = AccountAction.ActionType.ClearLdapAttribute
-                If PasswordModal.ShowDialog.GetValueOrDefault = True Then
-                    CurrentAction.ActionParameter = PasswordModal.SpecifiedText
+                ParameterDialog.EditingType = AccountAction.ActionType.ClearLdapAttribute
+                If ParameterDialog.ShowDialog.GetValueOrDefault = True Then
+                    CurrentAction.ActionParameter = ParameterDialog.SpecifiedText
                     Return True
                 End If
             Case AccountAction.ActionType.ExternalScript
-                Dim PasswordModal As New EnterTextParameterDialog
-                PasswordModal.EditingType = AccountAction.ActionType.ExternalScript
+                Dim ParameterDialog As New EnterTextParameterDialog
+                ParameterDialog.EditingType = AccountAction.ActionType.ExternalScript
                 If CurrentAction.PromptForValue = False AndAlso CurrentAction.ActionParameter IsNot Nothing Then
                     ' An ExternalScript parameter must be a List(Of String). Item 0 is the script and
                     ' an optional item 1 holds the extra arguments. Any other stored type makes
                     ' DirectCast throw an InvalidCastException, and this method does not catch it.
                     Dim ActionParams = DirectCast(CurrentAction.ActionParameter, Generic.List(Of String))
                     If ActionParams.Count > 0 Then
-                        PasswordModal.SpecifiedText = ActionParams(0)
+                        ParameterDialog.SpecifiedText = ActionParams(0)
                         ' A second item becomes the arguments only when the list holds exactly two
                         ' items; any further items are ignored.
-                        If ActionParams.Count = 2 Then PasswordModal.Arguments = ActionParams(1)
+                        If ActionParams.Count = 2 Then ParameterDialog.Arguments = ActionParams(1)
                     End If
                 End If
-                If PasswordModal.ShowDialog.GetValueOrDefault = True Then
+                If ParameterDialog.ShowDialog.GetValueOrDefault = True Then
                     Dim Params As New Generic.List(Of String)
-                    Params.Add(PasswordModal.SpecifiedText)
+                    Params.Add(ParameterDialog.SpecifiedText)
                     Dim ValueToSet = Params
                     ' Arguments are appended only when non-empty, so the stored list always has
                     ' one or two items. This matches what the prefill above reads back.
-                    If String.IsNullOrEmpty(PasswordModal.Arguments) = False Then
-                        ValueToSet.Add(PasswordModal.Arguments)
+                    If String.IsNullOrEmpty(ParameterDialog.Arguments) = False Then
+                        ValueToSet.Add(ParameterDialog.Arguments)
                     End If
                     CurrentAction.ActionParameter = ValueToSet
                     Return True
                 End If
             Case AccountAction.ActionType.Move
-                Dim PasswordModal As New EnterTextParameterDialog
-                PasswordModal.Domain = Domain
-                PasswordModal.Username = Username
-                PasswordModal.Password = Password
-                PasswordModal.EditingType = AccountAction.ActionType.Move
+                Dim ParameterDialog As New EnterTextParameterDialog
+                ParameterDialog.Domain = Domain
+                ParameterDialog.Username = Username
+                ParameterDialog.Password = Password
+                ParameterDialog.EditingType = AccountAction.ActionType.Move
                 If CurrentAction.PromptForValue = False AndAlso CurrentAction.ActionParameter IsNot Nothing Then
-                    PasswordModal.SpecifiedText = CurrentAction.ActionParameter
+                    ParameterDialog.SpecifiedText = CurrentAction.ActionParameter
                 End If
-                If PasswordModal.ShowDialog.GetValueOrDefault = True Then
-                    CurrentAction.ActionParameter = PasswordModal.SpecifiedText
+                If ParameterDialog.ShowDialog.GetValueOrDefault = True Then
+                    CurrentAction.ActionParameter = ParameterDialog.SpecifiedText
                     Return True
                 End If
             Case AccountAction.ActionType.RemoveFromGroup
-                Dim PasswordModal As New EnterTextParameterDialog
-                PasswordModal.Domain = Domain
-                PasswordModal.Username = Username
-                PasswordModal.Password = Password
-                PasswordModal.EditingType = AccountAction.ActionType.RemoveFromGroup
+                Dim ParameterDialog As New EnterTextParameterDialog
+                ParameterDialog.Domain = Domain
+                ParameterDialog.Username = Username
+                ParameterDialog.Password = Password
+                ParameterDialog.EditingType = AccountAction.ActionType.RemoveFromGroup
                 If CurrentAction.PromptForValue = False AndAlso CurrentAction.ActionParameter IsNot Nothing Then
-                    PasswordModal.SpecifiedText = CurrentAction.ActionParameter
+                    ParameterDialog.SpecifiedText = CurrentAction.ActionParameter
                 End If
-                If PasswordModal.ShowDialog.GetValueOrDefault = True Then
-                    CurrentAction.ActionParameter = PasswordModal.SpecifiedText
+                If ParameterDialog.ShowDialog.GetValueOrDefault = True Then
+                    CurrentAction.ActionParameter = ParameterDialog.SpecifiedText
                     Return True
                 End If
             Case AccountAction.ActionType.SetDescription
-                Dim PasswordModal As New EnterTextParameterDialog
-                PasswordModal.EditingType = AccountAction.ActionType.SetDescription
+                Dim ParameterDialog As New EnterTextParameterDialog
+                ParameterDialog.EditingType = AccountAction.ActionType.SetDescription
                 If CurrentAction.PromptForValue = False AndAlso CurrentAction.ActionParameter IsNot Nothing Then
-                    PasswordModal.SpecifiedText = CurrentAction.ActionParameter
+                    ParameterDialog.SpecifiedText = CurrentAction.ActionParameter
                 End If
-                If PasswordModal.ShowDialog.GetValueOrDefault = True Then
-                    CurrentAction.ActionParameter = PasswordModal.SpecifiedText
+                If ParameterDialog.ShowDialog.GetValueOrDefault = True Then
+                    CurrentAction.ActionParameter = ParameterDialog.SpecifiedText
                     Return True
                 End If
             Case AccountAction.ActionType.SetExpiryDate
-                Dim PasswordModal As New EnterExpiryDateDialog
+                Dim ParameterDialog As New EnterExpiryDateDialog
                 If CurrentAction.PromptForValue = False AndAlso CurrentAction.ActionParameter IsNot Nothing Then
                     ' For expiry, 0 means never expire. Any other value is a UTC Windows file
                     ' time, counted in 100-nanosecond ticks since 1601. CLng accepts both the
                     ' boxed Integer 0 written below and a stored Long.
                     If CLng(CurrentAction.ActionParameter) = 0 Then
-                        PasswordModal.NeverExpire = True
+                        ParameterDialog.NeverExpire = True
                     Else
-                        PasswordModal.SpecifiedDate = DateTime.FromFileTimeUtc(CLng(CurrentAction.ActionParameter))
+                        ParameterDialog.SpecifiedDate = DateTime.FromFileTimeUtc(CLng(CurrentAction.ActionParameter))
                     End If
                 End If
-                If PasswordModal.ShowDialog.GetValueOrDefault = True Then
-                    If PasswordModal.NeverExpire = True Then
+                If ParameterDialog.ShowDialog.GetValueOrDefault = True Then
+                    If ParameterDialog.NeverExpire = True Then
                         ' This stores a boxed Integer 0, not a Long. Readers that convert with
                         ' CLng, as above, accept it.
                         CurrentAction.ActionParameter = 0
                     Else
-                        CurrentAction.ActionParameter = PasswordModal.SpecifiedDate.ToFileTimeUtc
+                        CurrentAction.ActionParameter = ParameterDialog.SpecifiedDate.ToFileTimeUtc
                     End If
                     Return True
                 End If
             Case AccountAction.ActionType.ExportToFile
-                Dim PasswordModal As New EnterTextParameterDialog
-                PasswordModal.EditingType = AccountAction.ActionType.ExportToFile
+                Dim ParameterDialog As New EnterTextParameterDialog
+                ParameterDialog.EditingType = AccountAction.ActionType.ExportToFile
                 If CurrentAction.PromptForValue = False AndAlso CurrentAction.ActionParameter IsNot Nothing Then
-                    PasswordModal.SpecifiedText = CurrentAction.ActionParameter
+                    ParameterDialog.SpecifiedText = CurrentAction.ActionParameter
                 End If
-                If PasswordModal.ShowDialog.GetValueOrDefault = True Then
-                    CurrentAction.ActionParameter = PasswordModal.SpecifiedText
+                If ParameterDialog.ShowDialog.GetValueOrDefault = True Then
+                    CurrentAction.ActionParameter = ParameterDialog.SpecifiedText
                     Return True
                 End If
         End Select
