@@ -254,13 +254,12 @@ Friend Class Core
                 If ParameterDialog.ShowDialog.GetValueOrDefault = True Then
                     Dim Params As New Generic.List(Of String)
                     Params.Add(ParameterDialog.SpecifiedText)
-                    Dim ValueToSet = Params
                     ' Arguments are appended only when non-empty, so the stored list always has
                     ' one or two items. This matches what the prefill above reads back.
                     If String.IsNullOrEmpty(ParameterDialog.Arguments) = False Then
-                        ValueToSet.Add(ParameterDialog.Arguments)
+                        Params.Add(ParameterDialog.Arguments)
                     End If
-                    CurrentAction.ActionParameter = ValueToSet
+                    CurrentAction.ActionParameter = Params
                     Return True
                 End If
             Case AccountAction.ActionType.Move
