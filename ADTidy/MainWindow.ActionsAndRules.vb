@@ -57,7 +57,7 @@ Partial Public Class MainWindow
             ' This loop only validates and collects parameters. Nothing is performed until it has
             ' passed every action, so one rejected action cancels the whole sequence.
             For Each Action As AccountAction In Sequence.Actions
-                ' A sequence containing an ExecuteCommand action is refused as a whole, even if
+                ' A sequence containing an ExternalScript action is refused as a whole, even if
                 ' its other actions are allowed.
                 If Action.Type = AccountAction.ActionType.ExternalScript Then
                     MessageBox.Show("The External Script action is only available in the Standard Edition of AD " & _
